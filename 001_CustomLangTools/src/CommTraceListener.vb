@@ -1,0 +1,69 @@
+Imports System.Threading
+Imports System.Diagnostics
+
+''' <summary>
+''' Forwards trace text to the ULogTrace window. Messages are dropped while that window is Nothing
+''' or hidden.
+''' </summary>
+Public Class CommTraceListener
+    Inherits TraceListener
+
+    Private m_MessageQueue As Queue
+    Private m_Thread As Thread
+
+    Private Class TraceMessage
+        Public Message As String
+        Public Detail As String
+        Public Sub New(ByVal NewMessage As String, ByVal NewDetail As String)
+            Message = NewMessage
+            Detail = NewDetail
+        End Sub
+    End Class
+
+    Public Shared LogTrace As ULogTrace
+
+    Public Overrides Sub Write(ByVal message As String)
+        PushMessage(message)
+    End Sub
+    Public Overrides Sub WriteLine(ByVal message As String)
+        PushMessage(message & vbCrLf)
+    End Sub
+
+    Public Overrides Sub Fail(ByVal message As String)
+        PushMessage(message)
+    End Sub
+
+
+    Private Sub PushMessage(ByVal Message As String, Optional ByVal Detail As String = "")
+        Dim msg As New TraceMessage(Message, Detail)
+        If LogTrace IsNot Nothing AndAlso LogTrace.Visible Then
+            m_MessageQueue.Enqueue(msg)
+            ' A drain thread starts only when the queue goes from empty to one item. While it
+            ' runs, later messages just join the queue.
+            If m_MessageQueue.Count = 1 Then
+                m_Thread = New Thread(AddressOf DeQueuerThread)
+                m_Thread.Start()
+            End If
+        End If
+
+    End Sub
+
+    Private Sub DeQueuerThread()
+        While m_MessageQueue.Count > 0
+            Dim msg As TraceMessage = CType(m_MessageQueue.Dequeue, TraceMessage)
+            If LogTrace IsNot Nothing Then
+                LogTrace.Text &= msg.Message
+                LogTrace.Refresh()
+
+            End If
+            ' Paces the appends at one message every 50 ms.
+            Thread.Sleep(50)
+        End While
+    End Sub
+
+
+    Public Sub New()
+        MyBase.New()
+        m_MessageQueue = New Queue
+    End Sub
+End Class

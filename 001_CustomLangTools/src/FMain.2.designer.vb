@@ -1,0 +1,57 @@
+Partial Class FMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents ImageList1 As System.Windows.Forms.ImageList
+    Friend WithEvents ImageList2 As System.Windows.Forms.ImageList
+    Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip
+    Friend WithEvents StatusBar1 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents pctSerialPortState As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripButton1 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripButton2 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton3 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents btnSerialPortConfiguration As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripButton5 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents btnReadTexts As System.Windows.Forms.Button
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbLanguages As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbCodepages As System.Windows.Forms.ComboBox
+    Friend WithEvents txtCustomLangDescr As System.Windows.Forms.TextBox
+    Friend WithEvents txtCustomLangLbl As System.Windows.Forms.TextBox
+    Friend WithEvents txtSrcLangText As System.Windows.Forms.TextBox
+    Friend WithEvents txtCustomLangText As System.Windows.Forms.TextBox
+    Friend WithEvents ToolStripProgressBar1 As System.Windows.Forms.ToolStripProgressBar
+    Friend WithEvents btnSendCustomTexts As System.Windows.Forms.Button
+    Friend WithEvents btnGetCustomTexts As System.Windows.Forms.Button
+    Friend WithEvents ToolStripButton4 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton6 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents ToolStripButton7 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnCpySrcLang As System.Windows.Forms.Button
+    Friend WithEvents btnSearchSrcLang As System.Windows.Forms.Button
+    Friend WithEvents lblCodePage As System.Windows.Forms.Label
+    Friend WithEvents lblCustomLangDescr As System.Windows.Forms.Label
+    Friend WithEvents lblCustomLangLabel As System.Windows.Forms.Label
+    Friend WithEvents StatusBar2 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents btnSearchCustomLang As System.Windows.Forms.Button
+    Friend WithEvents txtSearchCustomLang As System.Windows.Forms.TextBox
+    Friend WithEvents ListBox1 As CustomLangTools.UScrollList
+    Friend WithEvents ListBox2 As CustomLangTools.UScrollList
+    Friend WithEvents txtSearchSrcLang As System.Windows.Forms.TextBox
+    Friend WithEvents btnCpyAllSrcLang As System.Windows.Forms.Button
+    Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
+    Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents btnVerify As System.Windows.Forms.Button
+    Friend WithEvents btnImport As System.Windows.Forms.Button
+    Friend WithEvents btnExport As System.Windows.Forms.Button
+    Friend WithEvents lblWarningText As System.Windows.Forms.Label
+    Friend WithEvents lblWarningImg As System.Windows.Forms.Label
+    Friend WithEvents tmrSerial As System.Windows.Forms.Timer
+    Friend WithEvents ImageList3 As System.Windows.Forms.ImageList
+    Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents rbtnBoth As System.Windows.Forms.RadioButton
+    Friend WithEvents rbtnWarnings As System.Windows.Forms.RadioButton
+End Class

@@ -1,0 +1,8 @@
+''' <summary>
+''' Contract exposing one integer size for a field.
+''' </summary>
+Public Interface IFieldStructure
+    Property FieldSize() As Integer
+
+
+End Interface
