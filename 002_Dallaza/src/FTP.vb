@@ -258,8 +258,9 @@ Public Class FTP
 
                 ms = GetInfo(intSendTo)
                 DirList = System.Text.Encoding.ASCII.GetString(ms.ToArray, 0, ms.Length)
-                strTemp = GetResponse() '(-) One more wait
-                If strTemp.Substring(0, 4) <> "150 " Then
+                ' The reply to LIST is checked; the one read after the data is the 226.
+                GetResponse() '(-) One more wait
+                If strTemp.Substring(0, 4) <> "150 " AndAlso strTemp.Substring(0, 4) <> "125 " Then
                     RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
 
                 End If
@@ -552,7 +553,8 @@ Public Class FTP
 
                 FileDet = System.Text.Encoding.ASCII.GetString(ms.ToArray, 0, ms.Length)
                 strTemp = GetResponse() '(-) One more wait
-                If strTemp.Substring(0, 4) <> "150 " Then
+                ' 125 (data connection already open) starts the transfer as 150 does.
+                If strTemp.Substring(0, 4) <> "150 " AndAlso strTemp.Substring(0, 4) <> "125 " Then
 
                     RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
 

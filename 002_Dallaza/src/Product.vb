@@ -202,6 +202,53 @@ Public Class Product
     End Property
 
     ''' <summary>
+    ''' Reads Product.ini beside the executable (section PRODUCT) into the Shared fields, once.
+    ''' Image and icon keys name files beside the executable; a file that is missing or not named
+    ''' leaves its field Nothing.
+    ''' </summary>
+    Public Shared Sub LoadProduct()
+        If mLoaded Then Exit Sub
+        Dim dict As New Dallaza.Dictionary.Dictionary(Application.StartupPath & "\Product.ini", "PRODUCT")
+        mProductName = dict.GetText("ProductName", Application.ProductName)
+        mCompany = dict.GetText("Company", "")
+        mAddress = dict.GetText("Address", "")
+        mCity = dict.GetText("City", "")
+        mCountry = dict.GetText("Country", "")
+        mPhone = dict.GetText("Phone", "")
+        mFax = dict.GetText("Fax", "")
+        mEmail = dict.GetText("Email", "")
+        mWWW = dict.GetText("Www", "")
+        mWCName = dict.GetText("WCName", "")
+        mNetUPdate = dict.GetText("NetUpdate", "0") = "1"
+        mIsCustom = dict.GetText("IsCustom", "0") = "1"
+        mProductIcon = CType(LoadImageFile(dict, "ProductIcon", True), Icon)
+        mCustIcon = CType(LoadImageFile(dict, "CustIcon", True), Icon)
+        mDriverIcon = CType(LoadImageFile(dict, "DriverIcon", True), Icon)
+        mWCIcon = CType(LoadImageFile(dict, "WCIcon", True), Icon)
+        mProductImage = CType(LoadImageFile(dict, "ProductImage", False), Bitmap)
+        mProductBackImage = CType(LoadImageFile(dict, "ProductBackImage", False), Bitmap)
+        mWCSkin = CType(LoadImageFile(dict, "WCSkin", False), Bitmap)
+        mWCWeightLabelLocation = ReadCoupleData(dict, "WCWeightLabelLocation")
+        mWCWeightLabelSize = New Size(ReadCoupleData(dict, "WCWeightLabelSize"))
+        mWCZeroKeyLocation = ReadCoupleData(dict, "WCZeroKeyLocation")
+        mWCZeroKeySize = New Size(ReadCoupleData(dict, "WCZeroKeySize"))
+        mWCTareKeyLocation = ReadCoupleData(dict, "WCTareKeyLocation")
+        mWCTareKeySize = New Size(ReadCoupleData(dict, "WCTareKeySize"))
+        mWCCKeyLocation = ReadCoupleData(dict, "WCCKeyLocation")
+        mWCCKeySize = New Size(ReadCoupleData(dict, "WCCKeySize"))
+        mLoaded = True
+    End Sub
+
+    Private Shared Function LoadImageFile(ByVal dict As Dallaza.Dictionary.Dictionary, ByVal key As String, ByVal isIcon As Boolean) As Object
+        Dim name As String = dict.GetText(key, "")
+        If name = "" OrElse Not IO.File.Exists(Application.StartupPath & "\" & name) Then Return Nothing
+        ' Read through a stream, so the path goes through the framework's file access.
+        Dim data As New IO.MemoryStream(IO.File.ReadAllBytes(Application.StartupPath & "\" & name))
+        If isIcon Then Return New Icon(data)
+        Return New Bitmap(data)
+    End Function
+
+    ''' <summary>
     ''' Reads an "x, y" pair stored under key and returns it as a Point, so "120, 45" gives (120,
     ''' 45). Any of these returns (-1, -1): a missing or empty value, anything other than exactly
     ''' two comma-separated parts (so "120,45,3" fails), a part that is not an integer, or a

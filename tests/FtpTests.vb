@@ -1,0 +1,94 @@
+Imports System.IO
+Imports System.Net
+Imports Dallaza
+Imports Xunit
+
+''' <summary>FTP against Debian's pyftpdlib on loopback, started here on a free port.</summary>
+Public Class FtpTests
+    Implements IDisposable
+
+    Private ReadOnly mRoot As String = NewFolder()
+    Private ReadOnly mPort As Integer = FreePort()
+    Private ReadOnly mServer As Process
+    Private ReadOnly mErrors As New List(Of Integer)
+
+    Public Sub New()
+        mServer = Process.Start(New ProcessStartInfo("/usr/bin/python3",
+            String.Format("-m pyftpdlib -i 127.0.0.1 -p {0} -w -d {1} -u tester -P secret", mPort, mRoot)) With {
+            .UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
+        mServer.BeginErrorReadLine()
+        mServer.BeginOutputReadLine()
+        Dim t As DateTime = DateTime.Now
+        Do
+            Try
+                Using c As New Sockets.TcpClient("127.0.0.1", mPort)
+                End Using
+                Exit Do
+            Catch ex As Sockets.SocketException
+                If (DateTime.Now - t).TotalSeconds > 10 Then Throw
+                Threading.Thread.Sleep(100)
+            End Try
+        Loop
+    End Sub
+
+    Public Shared Function FreePort() As Integer
+        Dim l As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        l.Start()
+        Dim port As Integer = CType(l.LocalEndpoint, IPEndPoint).Port
+        l.Stop()
+        Return port
+    End Function
+
+    Private Function Connect(ByVal password As String) As FTP
+        Dim ftp As New FTP(IPAddress.Loopback, mPort)
+        AddHandler ftp.ErrorOccured, Sub(code, msg) mErrors.Add(code)
+        ftp.IdVerify("tester", password)
+        Return ftp
+    End Function
+
+    <Fact>
+    Public Sub Session_ListsTransfersAndManagesFiles()
+        Dim ftp As FTP = Connect("secret")
+        Assert.True(ftp.Connected)
+        File.WriteAllText(Path.Combine(mRoot, "listed.txt"), "x")
+        Assert.Contains("listed.txt", ftp.DirList())
+
+        Dim local As String = Path.Combine(NewFolder(), "up.bin")
+        Dim data(40000) As Byte
+        For i As Integer = 0 To data.Length - 1
+            data(i) = CByte(i Mod 251)
+        Next
+        File.WriteAllBytes(local, data)
+        ftp.FtpPutFile(local, "remote.bin", data.Length)
+        Assert.Equal(data, File.ReadAllBytes(Path.Combine(mRoot, "remote.bin")))
+        Dim back As String = local & ".back"
+        ftp.FtpGetFile("remote.bin", back, data.Length)
+        Assert.Equal(data, File.ReadAllBytes(back))
+        Assert.Contains("remote.bin", ftp.FileDet("remote.bin"))
+
+        Assert.True(ftp.FolderOp("sub"))
+        Assert.True(Directory.Exists(Path.Combine(mRoot, "sub")))
+        Assert.True(ftp.FolderOp("sub", False))
+        Assert.False(Directory.Exists(Path.Combine(mRoot, "sub")))
+        Assert.True(ftp.RenameFile("remote.bin", "renamed.bin"))
+        Assert.True(File.Exists(Path.Combine(mRoot, "renamed.bin")))
+        Assert.True(ftp.DeleteFile("renamed.bin"))
+        Assert.False(File.Exists(Path.Combine(mRoot, "renamed.bin")))
+        Assert.StartsWith("200", ftp.FtpCommand("NOOP"))
+        Assert.Empty(mErrors)
+        ftp.Close()
+        Assert.False(ftp.Connected)
+    End Sub
+
+    <Fact>
+    Public Sub WrongPassword_RaisesServerRejectedPass()
+        Dim ftp As FTP = Connect("wrong")
+        Assert.Equal({CInt(FTP.EC.ServerRejectedPass)}, mErrors.ToArray())
+        ftp.Close()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not mServer.HasExited Then mServer.Kill()
+        mServer.WaitForExit()
+    End Sub
+End Class
