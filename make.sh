@@ -9,6 +9,7 @@ XUNIT=${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/
 
 build() {
     gcc -shared -fPIC -O2 -Wall -o stubs/kernel32/libkernel32ini.so stubs/kernel32/profile.c
+    dotnet build stubs/scale/Scale.vbproj -c Release -nologo -v q
     dotnet build tests/Tests.vbproj -c Release -nologo -v q
 }
 

@@ -66,3 +66,28 @@ Public Class DialogCloser
         mTimer.Dispose()
     End Sub
 End Class
+
+''' <summary>The scale stand-in (stubs/scale) started on a free loopback port; killed on Dispose.</summary>
+Public Class ScaleStandIn
+    Implements IDisposable
+
+    Public ReadOnly Port As Integer = FtpTests.FreePort()
+    Private ReadOnly mProcess As Process
+
+    Public Sub New(Optional ByVal version As String = "")
+        Dim exe As String = IO.Path.GetFullPath(IO.Path.Combine(StartupFolder, "..", "..", "..", "stubs", "scale", "bin", "Release", "Scale.exe"))
+        mProcess = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" {1} {2}", exe, Port, version)) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True})
+        mProcess.StandardOutput.ReadLine()
+    End Sub
+
+    ''' <summary>A closed SerialPort in TCP mode (Port 0) pointed at the stand-in.</summary>
+    Public Function NewPort() As Dallaza.Communication.SerialPort
+        Return New Dallaza.Communication.SerialPort(0, 9600, 8, Dallaza.Communication.Rs232.DataParity.Parity_None, Dallaza.Communication.Rs232.DataStopBit.StopBit_1, "127.0.0.1", Port)
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If Not mProcess.HasExited Then mProcess.Kill()
+        mProcess.WaitForExit()
+    End Sub
+End Class
