@@ -11,6 +11,7 @@ build() {
     gcc -shared -fPIC -O2 -Wall -o stubs/kernel32/libkernel32ini.so stubs/kernel32/profile.c
     dotnet build stubs/scale/Scale.vbproj -c Release -nologo -v q
     dotnet build tests/Tests.vbproj -c Release -nologo -v q
+    dotnet build examples/ScaleExample/ScaleExample.vbproj -c Release -nologo -v q
 }
 
 run_tests() {

@@ -15,7 +15,7 @@ Public Class CommCommandHeadersGetHeader
             m_Number = value
             Me.mValue = "HEAD," & m_Number.ToString.PadLeft(2, "0"c) & vbCrLf
             ' The number is part of the pattern, so a reply for another header does not match.
-            Me.ResponsePattern = "HEAD," & m_Number.ToString.PadLeft(2, "0"c) & ",(?<font>\w\w),(?<text>.+)[\r\n]+"
+            Me.ResponsePattern = "HEAD," & m_Number.ToString.PadLeft(2, "0"c) & ",(?<font>\w\w),(?<text>.+?)[\r\n]+"
         End Set
     End Property
 

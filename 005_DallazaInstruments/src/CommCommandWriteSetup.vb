@@ -3,6 +3,8 @@ Imports Dallaza.Communication
 Public Class CommCommandWriteSetup
     Inherits CommCommand
     Dim SetupValue As String
+    ' Set once the scale gave no answer at 115200 baud, so later write setups stay at 9600.
+    Public Shared Dont_TryBaud As Boolean = False
 
     ''' <summary>
     ''' Returns the index in SetupValue of the hex data for address FromAdd. SetupValue is read

@@ -21,7 +21,7 @@ Public Module Scale
 
     ' State
     Private SetupMode As Boolean = True
-    Private Silent As Boolean
+    Private AnswersLeft As Integer = -1                    ' -1: no limit
     Private Selected As Integer
     Private CustomHeader As String = "  ,                ,1252"
     Private CustomTexts As List(Of String)
@@ -91,7 +91,8 @@ Public Module Scale
                     pending.RemoveRange(0, eol + 2)
                 End If
                 Dim reply As String = Answer(command)
-                If reply IsNot Nothing AndAlso Not Silent Then
+                If reply IsNot Nothing AndAlso AnswersLeft <> 0 Then
+                    If AnswersLeft > 0 Then AnswersLeft -= 1
                     Dim bytes() As Byte = Latin1.GetBytes(reply & vbCrLf)
                     stream.Write(bytes, 0, bytes.Length)
                 End If
@@ -157,12 +158,17 @@ Public Module Scale
                 SethMode = Not SethMode
                 Return If(SethMode, "ON", "OFF")
             Case "SILENT"
-                Silent = True
+                AnswersLeft = 0
                 Return Nothing
             Case "G804000000FB"
                 Dim length As Integer = If(Memory.Count = 0, 0, Memory.Keys.Last() + 1)
                 Return Record("S8", length, "")
         End Select
+        m = RegularExpressions.Regex.Match(c, "^SILENT,(\d+)$")
+        If m.Success Then
+            AnswersLeft = CInt(m.Groups(1).Value)
+            Return Nothing
+        End If
         m = RegularExpressions.Regex.Match(c, "^TSECT(\d\d)$")
         If m.Success Then
             Dim i As Integer = CInt(m.Groups(1).Value)
