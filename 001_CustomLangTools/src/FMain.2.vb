@@ -196,7 +196,7 @@ Partial Public Class FMain
         Dim SerialPortState As CommCommandVers
         Dim Msg, FinalMsg As String
 
-        Dim Port = Configuration.DeSerializePort()
+        Dim Port = Rs232.DeSerializePort()
 
         m_SC = New SerialPort(Port)
 
@@ -519,19 +519,19 @@ Partial Public Class FMain
         ' Port settings can be changed only while not connected.
         If mComEnabled = False Then
 
-            Dim Port = Configuration.DeSerializePort()
+            Dim Port = Rs232.DeSerializePort()
 
             ' per vedere se lo strumento è collegato mi serve ad impostare l'icona sulla barra
             TempCom = New SerialPort(Port)
 
-            Port = Configuration.DeSerializePort()
+            Port = Rs232.DeSerializePort()
 
             ' per fare l'analisi
             Dim CustomFirmwareConfiguration As New SerialPort(Port)
 
             CustomFirmwareConfiguration.Config(mDictionary)
 
-            Port = Configuration.DeSerializePort()
+            Port = Rs232.DeSerializePort()
             TempCom = New SerialPort(Port)
 
         End If
