@@ -28,8 +28,25 @@ Public Class HelpTests
 End Class
 
 Public Class ProductTests
+    ''' <summary>Product loads once a process: the flag is cleared so this test reads its own file.</summary>
+    Private Shared Sub Unload()
+        GetType(Product).GetField("mLoaded", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
+    End Sub
+
     <Fact>
     Public Sub LoadProduct_ReadsProductIniBesideTheExecutable()
+        Dim shipped As String = Path.Combine(StartupFolder, "Product.ini")
+        Dim original() As Byte = File.ReadAllBytes(shipped)
+        Try
+            LoadFromTestFile()
+        Finally
+            File.WriteAllBytes(shipped, original)
+            Unload()
+        End Try
+    End Sub
+
+    Private Sub LoadFromTestFile()
+        Unload()
         Using bmp As New Bitmap(4, 4)
             bmp.Save(Path.Combine(StartupFolder, "product-test.png"), Imaging.ImageFormat.Png)
         End Using

@@ -547,12 +547,13 @@ Public Class FTP
                 'Sending response to the server's defaultport
                 mBytes = System.Text.Encoding.ASCII.GetBytes(strTemp)
                 mNetStream.Write(mBytes, 0, mBytes.Length)
-
+                ' As in DirList: the reply to LIST first, then the 226 after the data.
+                strTemp = GetResponse()
 
                 ms = GetInfo(intSendTo)
 
                 FileDet = System.Text.Encoding.ASCII.GetString(ms.ToArray, 0, ms.Length)
-                strTemp = GetResponse() '(-) One more wait
+                GetResponse() '(-) One more wait
                 ' 125 (data connection already open) starts the transfer as 150 does.
                 If strTemp.Substring(0, 4) <> "150 " AndAlso strTemp.Substring(0, 4) <> "125 " Then
 
