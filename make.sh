@@ -22,7 +22,7 @@ run_tests() {
     # The runner sits beside the tests, so Application.StartupPath is the tests' folder.
     cp -n "$XUNIT"/* "$out"/ 2>/dev/null || true
     set +e
-    xvfb-run -a mono "$out/xunit.console.exe" "$out/Tests.dll" -noshadow -parallel none "$@" | tee /tmp/xunit.log
+    timeout 1800 xvfb-run -a mono "$out/xunit.console.exe" "$out/Tests.dll" -noshadow -parallel none "$@" | tee /tmp/xunit.log
     local rc=${PIPESTATUS[0]}
     set -e
     local total failed errors

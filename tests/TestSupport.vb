@@ -14,6 +14,30 @@ Public Module TestSupport
         Return dir
     End Function
 
+    ''' <summary>Calls a Private member of an object, as its own code does.</summary>
+    Public Function CallPrivate(ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Return target.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, args)
+    End Function
+
+    Public Function GetPrivate(ByVal target As Object, ByVal name As String) As Object
+        Dim t As Type = target.GetType()
+        Do While t.GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance) Is Nothing
+            t = t.BaseType
+        Loop
+        Return t.GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(target)
+    End Function
+
+    ''' <summary>Types a file name into an open file dialog and presses its Open or Save button.</summary>
+    Public Sub ChooseFile(ByVal dialog As FileDialog, ByVal file As String)
+        CType(GetPrivate(dialog, "fileNameComboBox"), ComboBox).Text = file
+        CType(GetPrivate(dialog, "openSaveButton"), Button).PerformClick()
+    End Sub
+
+    ''' <summary>Presses a key in a control, as the keyboard does.</summary>
+    Public Sub PressKey(ByVal c As Control, ByVal key As Keys)
+        CallPrivate(c, "OnKeyDown", New KeyEventArgs(key))
+    End Sub
+
     Public Sub WriteText(ByVal file As String, ByVal text As String, Optional ByVal codepage As Integer = 1252)
         IO.File.WriteAllBytes(file, Encoding.GetEncoding(codepage).GetBytes(text.Replace(vbLf, vbCrLf)))
     End Sub
@@ -50,8 +74,16 @@ Public Class DialogCloser
             If mBefore.Contains(f) OrElse Not f.Visible OrElse Not f.Modal OrElse f.Tag Is Me Then Continue For
             f.Tag = Me
             Seen.Add(f.Text & "|" & MessageText(f))
-            If OnDialog IsNot Nothing Then OnDialog(f)
-            f.DialogResult = If(mAnswers.Count > 0, mAnswers.Dequeue(), DialogResult.OK)
+            Dim answer As DialogResult = If(mAnswers.Count > 0, mAnswers.Dequeue(), DialogResult.OK)
+            ' Run after this tick, so that a dialog the answer opens is closed by the next ticks.
+            f.BeginInvoke(New Action(Sub()
+                                         Try
+                                             If OnDialog IsNot Nothing Then OnDialog(f)
+                                         Catch ex As Exception
+                                             Seen.Add("!" & ex.ToString())
+                                         End Try
+                                         If f.Visible Then f.DialogResult = answer
+                                     End Sub))
         Next
     End Sub
 
@@ -85,6 +117,18 @@ Public Class ScaleStandIn
     Public Function NewPort() As Dallaza.Communication.SerialPort
         Return New Dallaza.Communication.SerialPort(0, 9600, 8, Dallaza.Communication.Rs232.DataParity.Parity_None, Dallaza.Communication.Rs232.DataStopBit.StopBit_1, "127.0.0.1", Port)
     End Function
+
+    ''' <summary>Sends one control line (SILENT, TALK) on a connection of its own.</summary>
+    Public Sub Send(ByVal line As String)
+        Dim p As Dallaza.Communication.SerialPort = NewPort()
+        p.Open()
+        Dim cmd As New Dallaza.Communication.CommCommand(p, "CONTROL", line & vbCrLf)
+        cmd.Start()
+        Do While Not cmd.Done
+            Threading.Thread.Sleep(5)
+        Loop
+        p.Close()
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not mProcess.HasExited Then mProcess.Kill()

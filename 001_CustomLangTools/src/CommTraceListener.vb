@@ -37,20 +37,27 @@ Public Class CommTraceListener
     Private Sub PushMessage(ByVal Message As String, Optional ByVal Detail As String = "")
         Dim msg As New TraceMessage(Message, Detail)
         If LogTrace IsNot Nothing AndAlso LogTrace.Visible Then
-            m_MessageQueue.Enqueue(msg)
             ' A drain thread starts only when the queue goes from empty to one item. While it
-            ' runs, later messages just join the queue.
-            If m_MessageQueue.Count = 1 Then
-                m_Thread = New Thread(AddressOf DeQueuerThread)
-                m_Thread.Start()
-            End If
+            ' runs, later messages just join the queue: it dequeues a message only after
+            ' appending it.
+            SyncLock m_MessageQueue
+                m_MessageQueue.Enqueue(msg)
+                If m_MessageQueue.Count = 1 Then
+                    m_Thread = New Thread(AddressOf DeQueuerThread)
+                    m_Thread.Start()
+                End If
+            End SyncLock
         End If
 
     End Sub
 
     Private Sub DeQueuerThread()
-        While m_MessageQueue.Count > 0
-            Dim msg As TraceMessage = CType(m_MessageQueue.Dequeue, TraceMessage)
+        Dim more As Boolean = True
+        While more
+            Dim msg As TraceMessage
+            SyncLock m_MessageQueue
+                msg = CType(m_MessageQueue.Peek, TraceMessage)
+            End SyncLock
             If LogTrace IsNot Nothing Then
                 LogTrace.Text &= msg.Message
                 LogTrace.Refresh()
@@ -58,6 +65,10 @@ Public Class CommTraceListener
             End If
             ' Paces the appends at one message every 50 ms.
             Thread.Sleep(50)
+            SyncLock m_MessageQueue
+                m_MessageQueue.Dequeue()
+                more = m_MessageQueue.Count > 0
+            End SyncLock
         End While
     End Sub
 

@@ -21,7 +21,7 @@ Public Class FLanguage
         Me.Text = mDictionary.GetText("TXT_LANGUAGE_FNAME", DTXT_LANGUAGE_FNAME)
 
         'find available *.ini files
-        Dim files As String() = Directory.GetFiles(Application.StartupPath & "\Language", "*.ini")
+        Dim files As String() = Directory.GetFiles(Path.Combine(Application.StartupPath, "Language"), "*.ini")
         Dim fname As String
         Dim fshort As String
         Dim split As String()
@@ -33,7 +33,7 @@ Public Class FLanguage
         For Each fshort In files
             'shorten fname ( ~/dir.../name.ext >> name.ext >> name )
             fname = fshort
-            split = fname.Split("\"c)
+            split = fname.Split(Path.DirectorySeparatorChar)
             fname = split(split.Length - 1)
             ' InStr is 1-based, so for "German.ini" it returns 7 and Substring(0, 6) yields
             ' "German".

@@ -258,8 +258,9 @@ Public Class FTP
 
                 ms = GetInfo(intSendTo)
                 DirList = System.Text.Encoding.ASCII.GetString(ms.ToArray, 0, ms.Length)
-                ' The reply to LIST is checked; the one read after the data is the 226.
-                GetResponse() '(-) One more wait
+                ' The reply to LIST is checked; the one read after the data is the 226, unless it
+                ' already came with the reply to LIST.
+                If Not strTemp.Contains("226 ") Then GetResponse() '(-) One more wait
                 If strTemp.Substring(0, 4) <> "150 " AndAlso strTemp.Substring(0, 4) <> "125 " Then
                     RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
 
@@ -467,7 +468,7 @@ Public Class FTP
                 Dim intDatPort As Integer = Me.cmdPasv2Port
                 ' FtpCommand reads the reply to RETR. The completion reply is read after the data
                 ' below.
-                FtpCommand("RETR " & strFile)
+                Dim retrReply As String = FtpCommand("RETR " & strFile)
 
 
                 ' intSize 0 lets the read stop when no more data is buffered.
@@ -477,7 +478,8 @@ Public Class FTP
                 bb.Write(aaa, 0, aaa.Length)
                 bb.Close()
                 FtpGetFile = ms
-                Dim temp As String = GetResponse()
+                ' On a fast link the 226 may already have come with the reply to RETR.
+                Dim temp As String = If(retrReply.Contains("226 "), retrReply.Substring(retrReply.IndexOf("226 ")), GetResponse())
                 ' 226 means transfer complete. The file is already written before this check, so
                 ' it exists even when a failure is reported.
                 If temp.Substring(0, 4) <> "226 " Then
@@ -553,7 +555,7 @@ Public Class FTP
                 ms = GetInfo(intSendTo)
 
                 FileDet = System.Text.Encoding.ASCII.GetString(ms.ToArray, 0, ms.Length)
-                GetResponse() '(-) One more wait
+                If Not strTemp.Contains("226 ") Then GetResponse() '(-) One more wait
                 ' 125 (data connection already open) starts the transfer as 150 does.
                 If strTemp.Substring(0, 4) <> "150 " AndAlso strTemp.Substring(0, 4) <> "125 " Then
 

@@ -90,6 +90,8 @@ Public Module Scale
                     command = text.Substring(0, eol)
                     pending.RemoveRange(0, eol + 2)
                 End If
+                ' TALK ends a SILENT spell.
+                If command = "TALK" Then AnswersLeft = -1
                 Dim reply As String = Answer(command)
                 If reply IsNot Nothing AndAlso AnswersLeft <> 0 Then
                     If AnswersLeft > 0 Then AnswersLeft -= 1
