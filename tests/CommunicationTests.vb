@@ -27,21 +27,13 @@ Public Class CommunicationTests
         mPort.Open()
     End Sub
 
-    Private Shared Function Run(ByVal cmd As CommCommand) As CommCommand
-        cmd.Start()
-        Do While Not cmd.Done
-            Threading.Thread.Sleep(5)
-        Loop
-        Return cmd
-    End Function
-
     <Fact>
     Public Sub MatchedAnswer_IsValidated()
         Assert.True(mPort.IsOpen())
         Dim validated As Boolean
         Dim cmd As New VersionCommand(mPort, "VER" & vbCrLf, "VER,(?<name>\w+),\d\d,\d\d,\d\d\r\n")
         AddHandler cmd.Validated, Sub(s, e) validated = True
-        Run(cmd)
+        RunCommand(cmd)
         Assert.Equal(0, cmd.LastException.Number)
         Assert.Equal("DEMOSCL", cmd.FirmwareName)
         Assert.Equal("VER,DEMOSCL,01,02,03" & vbCrLf, cmd.Response)
@@ -51,10 +43,10 @@ Public Class CommunicationTests
     <Fact>
     Public Sub ErrAnswer_GivesItsNumber_UnlessCheckErrIsOff()
         Dim cmd As New VersionCommand(mPort, "NOSUCH" & vbCrLf, "OK\r\n")
-        Assert.Equal(CInt(CommCommandExceptionType.ERR01), Run(cmd).LastException.Number)
+        Assert.Equal(CInt(CommCommandExceptionType.ERR01), RunCommand(cmd).LastException.Number)
         Dim raw As New VersionCommand(mPort, "NOSUCH" & vbCrLf, "(?<name>.*)\r\n")
         raw.CheckErr = False
-        Assert.Equal(0, Run(raw).LastException.Number)
+        Assert.Equal(0, RunCommand(raw).LastException.Number)
         Assert.Equal("ERR01", raw.FirmwareName)
     End Sub
 
@@ -64,17 +56,17 @@ Public Class CommunicationTests
         Dim cmd As New VersionCommand(mPort, "VER" & vbCrLf, "NEVER\r\n")
         AddHandler cmd.TimedOut, Sub(s, e) timedOut = True
         Dim clock As Stopwatch = Stopwatch.StartNew()
-        Assert.Equal(-1, Run(cmd).LastException.Number)
+        Assert.Equal(-1, RunCommand(cmd).LastException.Number)
         Assert.True(timedOut)
         Assert.InRange(clock.ElapsedMilliseconds, 300, 3000)
         ' The late reply of the timed out command does not spoil the next one.
-        Assert.Equal("DEMOSCL", CType(Run(New VersionCommand(mPort, "VER" & vbCrLf, "VER,(?<name>\w+)")), VersionCommand).FirmwareName)
+        Assert.Equal("DEMOSCL", CType(RunCommand(New VersionCommand(mPort, "VER" & vbCrLf, "VER,(?<name>\w+)")), VersionCommand).FirmwareName)
     End Sub
 
     <Fact>
     Public Sub CommandWithoutPattern_AwaitsNothing()
         Dim cmd As New CommCommand(mPort, "TARE", "T" & vbCrLf)
-        Assert.Equal(0, Run(cmd).LastException.Number)
+        Assert.Equal(0, RunCommand(cmd).LastException.Number)
         Assert.Equal("", cmd.Response)
     End Sub
 

@@ -14,6 +14,15 @@ Public Module TestSupport
         Return dir
     End Function
 
+    ''' <summary>Starts a command and waits until it is done, as its callers do.</summary>
+    Public Function RunCommand(Of T As Dallaza.Communication.CommCommand)(ByVal cmd As T) As T
+        cmd.Start()
+        Do While Not cmd.Done
+            Threading.Thread.Sleep(5)
+        Loop
+        Return cmd
+    End Function
+
     ''' <summary>Calls a Private member of an object, as its own code does.</summary>
     Public Function CallPrivate(ByVal target As Object, ByVal name As String, ParamArray args() As Object) As Object
         Return target.GetType().GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(target, args)
@@ -122,11 +131,7 @@ Public Class ScaleStandIn
     Public Sub Send(ByVal line As String)
         Dim p As Dallaza.Communication.SerialPort = NewPort()
         p.Open()
-        Dim cmd As New Dallaza.Communication.CommCommand(p, "CONTROL", line & vbCrLf)
-        cmd.Start()
-        Do While Not cmd.Done
-            Threading.Thread.Sleep(5)
-        Loop
+        RunCommand(New Dallaza.Communication.CommCommand(p, "CONTROL", line & vbCrLf))
         p.Close()
     End Sub
 
