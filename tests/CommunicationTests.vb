@@ -5,10 +5,7 @@ Imports Xunit
 
 ''' <summary>The command engine through SerialPort in TCP mode against the scale stand-in.</summary>
 Public Class CommunicationTests
-    Implements IDisposable
-
-    Private ReadOnly mScale As New ScaleStandIn()
-    Private ReadOnly mPort As SerialPort = mScale.NewPort()
+    Inherits OpenScalePort
 
     ''' <summary>A command that keeps the firmware name OnValidate reads from the VER reply.</summary>
     Private Class VersionCommand
@@ -23,9 +20,6 @@ Public Class CommunicationTests
         End Sub
     End Class
 
-    Public Sub New()
-        mPort.Open()
-    End Sub
 
     <Fact>
     Public Sub MatchedAnswer_IsValidated()
@@ -70,10 +64,6 @@ Public Class CommunicationTests
         Assert.Equal("", cmd.Response)
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        mPort.Close()
-        mScale.Dispose()
-    End Sub
 End Class
 
 Public Class StxEtxProtocolTests

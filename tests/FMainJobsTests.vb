@@ -281,7 +281,7 @@ Public Class FMainJobsTests
                 OpenProject(file)
                 seen = Click(f.btnVerify, DialogResult.Yes, DialogResult.OK, DialogResult.OK)
                 Assert.StartsWith("CustomLangTools|Saved version in the file does not match", seen(1))
-                Assert.Equal("CustomLangTools|0 error(s) and 10 warning(s) found!".Replace("0 error(s) and ", ""), seen.Last().Replace("0 error(s) and ", ""))
+                Assert.Equal("CustomLangTools|10 warning(s) found!", seen.Last())
                 Assert.Equal("Peso", f.ListBox2.Items(0))
                 Assert.Equal("DEMOSCL Ver:01.03.00", f.StatusBar1.Text)
             Finally

@@ -4,10 +4,7 @@ Imports Xunit
 
 ''' <summary>Dallaza.Instruments' commands against the scale stand-in, one test a command group.</summary>
 Public Class InstrumentsTests
-    Implements IDisposable
-
-    Private ReadOnly mScale As New ScaleStandIn()
-    Private ReadOnly mPort As SerialPort = mScale.NewPort()
+    Inherits OpenScalePort
 
     Private Class Row
         Implements IPrintRow
@@ -16,9 +13,6 @@ Public Class InstrumentsTests
         Public Property VectorNumber As Integer Implements IPrintRow.VectorNumber
     End Class
 
-    Public Sub New()
-        mPort.Open()
-    End Sub
 
     <Fact>
     Public Sub Version_ReadsTheFourFields_AndVersOnlyInSetup()
@@ -156,8 +150,4 @@ Public Class InstrumentsTests
         CommCommandWriteSetup.Dont_TryBaud = False
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        mPort.Close()
-        mScale.Dispose()
-    End Sub
 End Class

@@ -140,3 +140,20 @@ Public Class ScaleStandIn
         mProcess.WaitForExit()
     End Sub
 End Class
+
+''' <summary>Base of the tests that talk to their own scale stand-in through an open port.</summary>
+Public MustInherit Class OpenScalePort
+    Implements IDisposable
+
+    Protected ReadOnly mScale As New ScaleStandIn()
+    Protected ReadOnly mPort As Dallaza.Communication.SerialPort = mScale.NewPort()
+
+    Protected Sub New()
+        mPort.Open()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        mPort.Close()
+        mScale.Dispose()
+    End Sub
+End Class
