@@ -87,6 +87,42 @@ Public Class FtpTests
         ftp.Close()
     End Sub
 
+    ''' <summary>Runs a call that fails; it must end within seconds, raise that error alone and leave the session answering.</summary>
+    Private Sub EndsWithError(ByVal ftp As FTP, ByVal code As FTP.EC, ByVal failing As Action)
+        mErrors.Clear()
+        Assert.True(Threading.Tasks.Task.Run(failing).Wait(TimeSpan.FromSeconds(10)), code.ToString() & ": the call did not end")
+        Assert.Equal({CInt(code)}, mErrors.ToArray())
+        Assert.StartsWith("200", ftp.FtpCommand("NOOP"))
+    End Sub
+
+    <Fact>
+    Public Sub MissingFolderRemoteFileOrLocalFile_EndsWithItsError()
+        Dim ftp As FTP = Connect("secret")
+        Dim listing As String = Nothing
+        EndsWithError(ftp, FTP.EC.ServerDeniedDirList, Sub() listing = ftp.DirList("nodir"))
+        Assert.Equal("", listing)
+        EndsWithError(ftp, FTP.EC.ServerDeniedDirList, Sub() listing = ftp.FileDet("nofile"))
+        Assert.Equal("", listing)
+        Dim dest As String = Path.Combine(NewFolder(), "missing.bin")
+        EndsWithError(ftp, FTP.EC.DownUpLoadFailure, Sub() ftp.FtpGetFile("missing.bin", dest, 0))
+        Assert.False(File.Exists(dest))
+        EndsWithError(ftp, FTP.EC.UploadFailed, Sub() ftp.FtpPutFile(dest, "up.bin", 0))
+        ftp.Close()
+    End Sub
+
+    <Fact>
+    Public Sub DownloadOfUnknownSize_ReadsUntilTheServerCloses()
+        Dim data(300000) As Byte
+        Call New Random(7).NextBytes(data)
+        File.WriteAllBytes(Path.Combine(mRoot, "big.bin"), data)
+        Dim ftp As FTP = Connect("secret")
+        Dim dest As String = Path.Combine(NewFolder(), "big.bin")
+        ftp.FtpGetFile("big.bin", dest, 0)
+        Assert.Equal(data, File.ReadAllBytes(dest))
+        Assert.Empty(mErrors)
+        ftp.Close()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not mServer.HasExited Then mServer.Kill()
         mServer.WaitForExit()

@@ -255,16 +255,18 @@ Public Class FTP
                 mNetStream.Write(mBytes, 0, mBytes.Length)
                 'get response first
                 strTemp = GetResponse()
+                ' A denied LIST sends no data: the data connection is closed unread.
+                If strTemp.Substring(0, 4) <> "150 " AndAlso strTemp.Substring(0, 4) <> "125 " Then
+                    RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
+                    mTCPData.Close()
+                    Return ""
+                End If
 
                 ms = GetInfo(intSendTo)
                 DirList = System.Text.Encoding.ASCII.GetString(ms.ToArray, 0, ms.Length)
-                ' The reply to LIST is checked; the one read after the data is the 226, unless it
-                ' already came with the reply to LIST.
+                ' The one read after the data is the 226, unless it already came with the reply
+                ' to LIST.
                 If Not strTemp.Contains("226 ") Then GetResponse() '(-) One more wait
-                If strTemp.Substring(0, 4) <> "150 " AndAlso strTemp.Substring(0, 4) <> "125 " Then
-                    RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
-
-                End If
 
             Catch exc As Exception
                 RaiseEvent ErrorOccured(EC.DirListFailed, exc.ToString)
@@ -339,7 +341,8 @@ Public Class FTP
                 RaiseEvent Transferring(intDown, BytesWillRec)
                 '********when filelength !
                 If BytesWillRec = 0 Then
-                    While mDataStream.DataAvailable
+                    ' Read returns 0 once the server has closed the data connection.
+                    While intBytesRec > 0
                         ReDim mBytes(mTCPData.ReceiveBufferSize)
                         intBytesRec = mDataStream.Read(mBytes, 0, mTCPData.ReceiveBufferSize)
                         ms.Write(mBytes, 0, intBytesRec)
@@ -423,6 +426,8 @@ Public Class FTP
                 mTCPData.Close()
             Catch exc As Exception
                 RaiseEvent ErrorOccured(EC.UploadFailed, exc.ToString)
+                ' Closed on failure too, so the server ends the transfer and replies.
+                mTCPData.Close()
             End Try
         Else
             RaiseEvent ErrorOccured(EC.InvalidFileLength, "Invalid declared file length!")
@@ -469,9 +474,14 @@ Public Class FTP
                 ' FtpCommand reads the reply to RETR. The completion reply is read after the data
                 ' below.
                 Dim retrReply As String = FtpCommand("RETR " & strFile)
+                ' A refused RETR sends no data: nothing is read and no file is written.
+                If retrReply.Substring(0, 4) <> "150 " AndAlso retrReply.Substring(0, 4) <> "125 " Then
+                    RaiseEvent ErrorOccured(EC.DownUpLoadFailure, "Transfer failure!")
+                    mTCPData.Close()
+                    Return ms
+                End If
 
-
-                ' intSize 0 lets the read stop when no more data is buffered.
+                ' intSize 0 reads until the server closes the data connection.
                 ms = OtherPortGet(intDatPort, intSize)
                 aaa = ms.ToArray
                 Dim bb As IO.FileStream = File.OpenWrite(strDest)
@@ -551,17 +561,18 @@ Public Class FTP
                 mNetStream.Write(mBytes, 0, mBytes.Length)
                 ' As in DirList: the reply to LIST first, then the 226 after the data.
                 strTemp = GetResponse()
+                ' 125 (data connection already open) starts the transfer as 150 does.
+                If strTemp.Substring(0, 4) <> "150 " AndAlso strTemp.Substring(0, 4) <> "125 " Then
+
+                    RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
+                    mTCPData.Close()
+                    Return ""
+                End If
 
                 ms = GetInfo(intSendTo)
 
                 FileDet = System.Text.Encoding.ASCII.GetString(ms.ToArray, 0, ms.Length)
                 If Not strTemp.Contains("226 ") Then GetResponse() '(-) One more wait
-                ' 125 (data connection already open) starts the transfer as 150 does.
-                If strTemp.Substring(0, 4) <> "150 " AndAlso strTemp.Substring(0, 4) <> "125 " Then
-
-                    RaiseEvent ErrorOccured(EC.ServerDeniedDirList, "Server denied DirListCommand!")
-
-                End If
 
             Catch exc As Exception
                 RaiseEvent ErrorOccured(EC.DirListFailed, exc.ToString)
@@ -585,7 +596,8 @@ Public Class FTP
                 intDown = intBytesRec
                 '********when filelength !
                 If BytesWillRec = 0 Then
-                    While mDataStream.DataAvailable
+                    ' Read returns 0 once the server has closed the data connection.
+                    While intBytesRec > 0
                         ReDim mBytes(mTCPData.ReceiveBufferSize)
                         intBytesRec = mDataStream.Read(mBytes, 0, mTCPData.ReceiveBufferSize)
                         ms.Write(mBytes, 0, intBytesRec)
