@@ -64,6 +64,13 @@ Public Class CommunicationTests
         Assert.Equal("", cmd.Response)
     End Sub
 
+    <Fact>
+    Public Sub Purge_OverTcp_SucceedsWhileOpen()
+        Assert.True(mPort.Purge())
+        mPort.Close()
+        Assert.False(mPort.Purge())
+    End Sub
+
 End Class
 
 Public Class StxEtxProtocolTests

@@ -7,6 +7,9 @@
  * The .ini file is read as raw bytes in its own code page: every byte above 127 is written
  * back as the UTF-8 form of the character with the same code (U+0080 to U+00FF), which is
  * what Dictionary.GetText expects before it decodes with the language's code page.
+ *
+ * It also stands in for kernel32's PurgeComm, which Dallaza.Communication's Rs232 calls even on
+ * a TCP link (DallazaCommunication.dll.config maps "kernel32.dll" here too).
  */
 #include <ctype.h>
 #include <stdio.h>
@@ -155,4 +158,15 @@ int GetPrivateProfileSection(const char *app, char *ret, int size, const char *f
     ret[o.bytes] = 0;
     if (o.bytes == 0) ret[1] = 0;
     return o.chars;
+}
+
+/*
+ * This library opens no COM port, so every handle is unknown to it: as on Windows for a handle
+ * that is not a COM port, the call fails and returns 0.
+ */
+int PurgeComm(int handle, int flags)
+{
+    (void)handle;
+    (void)flags;
+    return 0;
 }
