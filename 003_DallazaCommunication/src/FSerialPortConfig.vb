@@ -6,114 +6,99 @@
 ''' edit_enabled.
 ''' </summary>
 Public Class FSerialPortConfig
-    Inherits System.Windows.Forms.Form
 
-    Friend WithEvents rbtnSerial As New RadioButton
-    Friend WithEvents rbtnNetwork As New RadioButton
-    Friend numComPort As New NumericUpDown
-    Friend cmbBaudRate As New ComboBox
-    Friend cmbDataBit As New ComboBox
-    Friend cmbParity As New ComboBox
-    Friend cmbStopBit As New ComboBox
-    Friend txtIPAddress As New TextBox
-    Friend numTcpPort As New NumericUpDown
-    Friend WithEvents btnOk As New Button
-    Friend btnCancel As New Button
-
+#Region "Local vars"
+    Private mDictionary As Dallaza.Dictionary.Dictionary
+    Private mEditEnabled As Boolean
     Private mRs As Rs232
     Private mConfigFile As String
     Private mUseStream As Boolean
     Private mXml As String
+#End Region
 
+#Region "Constants"
+    Private Const DTXT_PORTCFG_FNAME As String = "Communication"
+    Private Const DTXT_PORTCFG_SERIAL As String = "COM port"
+    Private Const DTXT_PORTCFG_NETWORK As String = "Network"
+    Private Const DTXT_PORTCFG_BAUDRATE As String = "Baud rate"
+    Private Const DTXT_PORTCFG_DATABIT As String = "Data bits"
+    Private Const DTXT_PORTCFG_PARITY As String = "Parity"
+    Private Const DTXT_PORTCFG_STOPBIT As String = "Stop bits"
+    Private Const DTXT_PORTCFG_IPADDRESS As String = "Server IP address"
+    Private Const DTXT_PORTCFG_TCPPORT As String = "TCP port"
+    Private Const DTXT_OK As String = "OK"
+    Private Const DTXT_CANCEL As String = "Cancel"
+#End Region
+
+#Region "New"
     Public Sub New(ByVal dict As Dallaza.Dictionary.Dictionary, ByVal edit_enabled As Boolean, ByVal config_file As String, ByVal use_stream As Boolean)
         MyBase.New()
+        InitializeComponent()
+        mDictionary = dict
+        mEditEnabled = edit_enabled
         mConfigFile = config_file
         mUseStream = use_stream
         mRs = Rs232.DeSerializePort(config_file)
         mXml = mRs.SerializePortToXml()
+    End Sub
+#End Region
 
-        Text = dict.GetText("TXT_PORTCFG_FNAME", "Communication")
-        FormBorderStyle = FormBorderStyle.FixedDialog
-        MaximizeBox = False
-        MinimizeBox = False
-        StartPosition = FormStartPosition.CenterParent
-        ClientSize = New Size(330, 250)
-        AcceptButton = btnOk
-        CancelButton = btnCancel
+    Private Sub FSerialPortConfig_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Me.Text = mDictionary.GetText("TXT_PORTCFG_FNAME", DTXT_PORTCFG_FNAME)
+        Me.rbtnSerial.Text = mDictionary.GetText("TXT_PORTCFG_SERIAL", DTXT_PORTCFG_SERIAL)
+        Me.rbtnNetwork.Text = mDictionary.GetText("TXT_PORTCFG_NETWORK", DTXT_PORTCFG_NETWORK)
+        Me.lblBaudRate.Text = mDictionary.GetText("TXT_PORTCFG_BAUDRATE", DTXT_PORTCFG_BAUDRATE)
+        Me.lblDataBit.Text = mDictionary.GetText("TXT_PORTCFG_DATABIT", DTXT_PORTCFG_DATABIT)
+        Me.lblParity.Text = mDictionary.GetText("TXT_PORTCFG_PARITY", DTXT_PORTCFG_PARITY)
+        Me.lblStopBit.Text = mDictionary.GetText("TXT_PORTCFG_STOPBIT", DTXT_PORTCFG_STOPBIT)
+        Me.lblIPAddress.Text = mDictionary.GetText("TXT_PORTCFG_IPADDRESS", DTXT_PORTCFG_IPADDRESS)
+        Me.lblTcpPort.Text = mDictionary.GetText("TXT_PORTCFG_TCPPORT", DTXT_PORTCFG_TCPPORT)
+        Me.btnOk.Text = mDictionary.GetText("TXT_OK", DTXT_OK)
+        Me.btnCancel.Text = mDictionary.GetText("TXT_CANCEL", DTXT_CANCEL)
 
-        rbtnSerial.Text = dict.GetText("TXT_PORTCFG_SERIAL", "COM port")
-        rbtnNetwork.Text = dict.GetText("TXT_PORTCFG_NETWORK", "Network")
-        AddRow(0, rbtnSerial, numComPort)
-        AddRow(1, New Label With {.Text = dict.GetText("TXT_PORTCFG_BAUDRATE", "Baud rate")}, cmbBaudRate)
-        AddRow(2, New Label With {.Text = dict.GetText("TXT_PORTCFG_DATABIT", "Data bits")}, cmbDataBit)
-        AddRow(3, New Label With {.Text = dict.GetText("TXT_PORTCFG_PARITY", "Parity")}, cmbParity)
-        AddRow(4, New Label With {.Text = dict.GetText("TXT_PORTCFG_STOPBIT", "Stop bits")}, cmbStopBit)
-        AddRow(5, rbtnNetwork, Nothing)
-        AddRow(6, New Label With {.Text = dict.GetText("TXT_PORTCFG_IPADDRESS", "Server IP address")}, txtIPAddress)
-        AddRow(7, New Label With {.Text = dict.GetText("TXT_PORTCFG_TCPPORT", "TCP port")}, numTcpPort)
-
-        numComPort.Minimum = 1
-        numComPort.Maximum = 255
-        numTcpPort.Minimum = 0
-        numTcpPort.Maximum = 65535
-        For Each b As Integer In {1200, 2400, 4800, 9600, 19200, 38400, 57600, 115200}
-            cmbBaudRate.Items.Add(b.ToString())
-        Next
-        cmbDataBit.Items.AddRange(New Object() {"7", "8"})
         For Each p As Rs232.DataParity In [Enum].GetValues(GetType(Rs232.DataParity))
-            cmbParity.Items.Add(p)
+            Me.cmbParity.Items.Add(p)
         Next
         For Each s As Rs232.DataStopBit In [Enum].GetValues(GetType(Rs232.DataStopBit))
-            cmbStopBit.Items.Add(s)
+            Me.cmbStopBit.Items.Add(s)
         Next
 
-        rbtnNetwork.Checked = mRs.Port <= 0
-        rbtnSerial.Checked = mRs.Port > 0
-        numComPort.Value = Math.Max(1, Math.Min(255, mRs.Port))
-        cmbBaudRate.Text = mRs.BaudRate.ToString()
-        cmbDataBit.Text = mRs.DataBit.ToString()
-        cmbParity.SelectedItem = mRs.Parity
-        cmbStopBit.SelectedItem = mRs.StopBit
-        txtIPAddress.Text = mRs.IPAddress
-        numTcpPort.Value = Math.Max(0, Math.Min(65535, mRs.TCPPort))
+        'Preset the settings read from the file
+        Me.rbtnNetwork.Checked = mRs.Port <= 0
+        Me.rbtnSerial.Checked = mRs.Port > 0
+        Me.numComPort.Value = Math.Max(1, Math.Min(255, mRs.Port))
+        Me.cmbBaudRate.Text = mRs.BaudRate.ToString()
+        Me.cmbDataBit.Text = mRs.DataBit.ToString()
+        Me.cmbParity.SelectedItem = mRs.Parity
+        Me.cmbStopBit.SelectedItem = mRs.StopBit
+        Me.txtIPAddress.Text = mRs.IPAddress
+        Me.numTcpPort.Value = Math.Max(0, Math.Min(65535, mRs.TCPPort))
 
-        btnOk.Text = dict.GetText("TXT_OK", "OK")
-        btnOk.SetBounds(150, 215, 80, 26)
-        btnCancel.Text = dict.GetText("TXT_CANCEL", "Cancel")
-        btnCancel.SetBounds(240, 215, 80, 26)
-        btnCancel.DialogResult = DialogResult.Cancel
-        Controls.Add(btnOk)
-        Controls.Add(btnCancel)
-
-        For Each c As Control In Controls
-            If c IsNot btnCancel Then c.Enabled = edit_enabled
+        For Each c As Control In Me.Controls
+            If c IsNot Me.btnCancel Then c.Enabled = mEditEnabled
         Next
     End Sub
 
-    Private Sub AddRow(ByVal row As Integer, ByVal caption As Control, ByVal field As Control)
-        caption.SetBounds(10, 10 + row * 25, 150, 22)
-        Controls.Add(caption)
-        If field IsNot Nothing Then
-            field.SetBounds(165, 10 + row * 25, 155, 22)
-            Controls.Add(field)
-        End If
-    End Sub
-
+#Region "Exported functions"
     ''' <summary>The XML of the settings: as read, or as confirmed with OK.</summary>
     Public Function SerializedXml() As String
         Return mXml
     End Function
+#End Region
 
-    Private Sub btnOk_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnOk.Click
-        mRs.Port = If(rbtnNetwork.Checked, 0, CInt(numComPort.Value))
-        mRs.BaudRate = CInt(Val(cmbBaudRate.Text))
-        mRs.DataBit = CInt(Val(cmbDataBit.Text))
-        If cmbParity.SelectedItem IsNot Nothing Then mRs.Parity = CType(cmbParity.SelectedItem, Rs232.DataParity)
-        If cmbStopBit.SelectedItem IsNot Nothing Then mRs.StopBit = CType(cmbStopBit.SelectedItem, Rs232.DataStopBit)
-        mRs.IPAddress = txtIPAddress.Text
-        mRs.TCPPort = CInt(numTcpPort.Value)
+#Region "Control events"
+    Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
+        mRs.Port = If(Me.rbtnNetwork.Checked, 0, CInt(Me.numComPort.Value))
+        mRs.BaudRate = CInt(Val(Me.cmbBaudRate.Text))
+        mRs.DataBit = CInt(Val(Me.cmbDataBit.Text))
+        If Me.cmbParity.SelectedItem IsNot Nothing Then mRs.Parity = CType(Me.cmbParity.SelectedItem, Rs232.DataParity)
+        If Me.cmbStopBit.SelectedItem IsNot Nothing Then mRs.StopBit = CType(Me.cmbStopBit.SelectedItem, Rs232.DataStopBit)
+        mRs.IPAddress = Me.txtIPAddress.Text
+        mRs.TCPPort = CInt(Me.numTcpPort.Value)
         mXml = mRs.SerializePortToXml()
         If Not mUseStream Then mRs.SerializePort(mConfigFile)
-        DialogResult = DialogResult.OK
+        Me.DialogResult = DialogResult.OK
     End Sub
+#End Region
+
 End Class
