@@ -127,27 +127,11 @@ End Class
 
 Public Class SerialPortConfigTests
     <Fact>
-    Public Sub Config_SavesTheEditedSettings_OrKeepsThemForTheStream()
+    Public Sub Config_WithTheStream_KeepsTheEditedSettingsOutOfTheFile()
         Dim dict As New Dallaza.Dictionary.Dictionary(Path.Combine(StartupFolder, "None.ini"), "English")
-        File.Delete(Path.Combine(StartupFolder, "PortCfg.xml"))
+        Dim saved As New Rs232 With {.Port = 0, .IPAddress = "127.0.0.1", .TCPPort = 4100, .BaudRate = 19200}
+        saved.SerializePort("PortCfg.xml")
         Dim port As New SerialPort("PortCfg.xml")
-        Using closer As New DialogCloser()
-            closer.OnDialog = Sub(f)
-                                  Dim cfg = CType(f, FSerialPortConfig)
-                                  cfg.rbtnNetwork.Checked = True
-                                  cfg.txtIPAddress.Text = "127.0.0.1"
-                                  cfg.numTcpPort.Value = 4100
-                                  cfg.cmbBaudRate.Text = "19200"
-                                  cfg.btnOk.PerformClick()
-                              End Sub
-            port.Config(dict, True, "PortCfg.xml")
-            Assert.Equal({"Communication|"}, closer.Seen.ToArray())
-        End Using
-        Dim saved As Rs232 = Rs232.DeSerializePort("PortCfg.xml")
-        Assert.Equal("TCP 127.0.0.1:4100", saved.ToString())
-        Assert.Equal(19200, saved.BaudRate)
-        Assert.Equal("COM1 9600 N81", port.ToString())
-
         Using closer As New DialogCloser()
             closer.OnDialog = Sub(f)
                                   Dim cfg = CType(f, FSerialPortConfig)

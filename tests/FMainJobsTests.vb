@@ -129,6 +129,21 @@ Public Class FMainJobsTests
     End Sub
 
     <Fact>
+    Public Sub Scrolling_EitherList_KeepsTheOtherLevel()
+        ' Four rows show, so the twelve texts scroll.
+        f.ListBox1.Height = 4 * f.ListBox1.ItemHeight
+        f.ListBox2.Height = 4 * f.ListBox2.ItemHeight
+        For Each scroll In {Tuple.Create(f.ListBox1, f.ListBox2, 6), Tuple.Create(f.ListBox2, f.ListBox1, 2)}
+            scroll.Item1.TopIndex = scroll.Item3
+            Dim t As Stopwatch = Stopwatch.StartNew()
+            Do Until scroll.Item2.TopIndex = scroll.Item3 OrElse t.ElapsedMilliseconds > 2000
+                Application.DoEvents()
+            Loop
+            Assert.Equal(scroll.Item3, scroll.Item2.TopIndex)
+        Next
+    End Sub
+
+    <Fact>
     Public Sub Search_WithTheFindOptionsKeptInConfiguration()
         Using closer As New DialogCloser()
             closer.OnDialog = Sub(d)
@@ -442,9 +457,16 @@ Public Class FormsTests
                     Application.DoEvents()
                 Loop
                 Assert.Equal("VER sent" & vbCrLf & "reply", log.Text)
+                ' Shown again, the log gets the next text; one written while hidden would come first.
                 log.Visible = False
                 Trace.Write("hidden")
-                Assert.DoesNotContain("hidden", log.Text)
+                log.Visible = True
+                Trace.Write("shown")
+                t.Restart()
+                Do While Not log.Text.Contains("shown") AndAlso t.ElapsedMilliseconds < 5000
+                    Application.DoEvents()
+                Loop
+                Assert.Equal("VER sent" & vbCrLf & "reply" & "shown", log.Text)
             Finally
                 Trace.Listeners.Remove(listener)
                 CommTraceListener.LogTrace = Nothing
