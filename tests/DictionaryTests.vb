@@ -56,6 +56,18 @@ Public Class DictionaryTests
     End Sub
 
     <Fact>
+    Public Sub EmptyCodeOrCodePage_LeavesTheOtherFieldsInPlace()
+        Dim de = Dictionary.LanguageInfoFromID(mDir & "\Languages.ini", "3")
+        Assert.Equal("", de.LanguageCode)
+        Assert.Equal(1252, de.LanguageWindCode)
+        Dim dir As String = NewFolder()
+        WriteText(Path.Combine(dir, "Languages.ini"), "[LANGUAGES]" & vbLf & "1=Plain;PL;" & vbLf)
+        WriteText(Path.Combine(dir, "Plain.ini"), "[Plain]" & vbLf & "HELLO=Hi" & vbLf)
+        Assert.Equal("PL", Dictionary.LanguageInfoFromName(dir & "\Languages.ini", "Plain").LanguageCode)
+        Assert.Equal("Hi", New Dictionary(dir & "\Plain.ini", "Plain").GetText("HELLO", ""))
+    End Sub
+
+    <Fact>
     Public Sub AvailableLanguages_SortsByNameAndReadsLocalNames()
         Dim all = Dictionary.AvailableLanguages(mDir & "\Languages.ini")
         Assert.Equal({"Deutsch", "English", "Russian"}, all.Select(Function(l) l.LanguageName).ToArray())

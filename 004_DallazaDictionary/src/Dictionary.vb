@@ -53,11 +53,11 @@ Public Class Dictionary
 			If Not langinfo Is Nothing Then
                 Dim sourceEncoding As Encoding = Encoding.GetEncoding(langinfo.LanguageWindCode)
                 Dim targetEncoding As Encoding = Encoding.Unicode
-                ' Each character code becomes one byte, and CByte throws OverflowException for
-                ' codes above 255.
+                ' Each character code becomes one byte. A character above 255 is one that the
+                ' system code page made of a byte above 127, and Asc gives that byte back.
                 Dim sourceBytes(s.Length - 1) As Byte
                 For i As Integer = 0 To s.Length - 1
-                    sourceBytes(i) = CByte(AscW(s(i)))
+                    sourceBytes(i) = CByte(If(AscW(s(i)) > 255, Asc(s(i)), AscW(s(i))))
 				Next
 				' The bytes are then decoded in the language's code page; with 1251, code 233
 				' becomes U+0439.
@@ -175,8 +175,8 @@ Public Class Dictionary
             	res.LanguageID = p.key
             	res.LanguageName = line(0)
             	res.LanguageCode = line(1)
-            	' A code page that isn't numeric throws InvalidCastException.
-            	res.LanguageWindCode = line(2)
+            	' A code page that isn't numeric throws InvalidCastException; an empty one stays 0.
+            	If line(2) <> "" Then res.LanguageWindCode = line(2)
             	' LCIDs that fail to parse are skipped, and LanguageLCID stays Nothing when none
             	' parse.
             	If line.Length > 3 AndAlso line(3) <> "" Then
@@ -208,15 +208,13 @@ Public Class Dictionary
 		End If
 		
     	For Each p As APIs.Pair In pairs            
-            ' Unlike LanguageInfoFromName, empty fields are removed here, so fields after an empty
-            ' one shift left.
-            Dim line() As String = p.value.Split(New String() {";"},StringSplitOptions.RemoveEmptyEntries)
+            Dim line() As String = p.value.Split(New String() {";"},StringSplitOptions.None)
             If(p.key.ToUpper = langID.ToUpper)
             	res = New Dictionary.SLanguage
             	res.LanguageID = p.key
             	res.LanguageName = line(0)
             	res.LanguageCode = line(1)
-            	res.LanguageWindCode = line(2)
+            	If line(2) <> "" Then res.LanguageWindCode = line(2)
             	If line.Length > 3 AndAlso line(3) <> "" Then
             		Dim lcidlist() As String = line(3).Split(New String() {","}, StringSplitOptions.RemoveEmptyEntries)
             		For Each lcid As String In lcidlist
