@@ -94,6 +94,11 @@ Public Class InstrumentsTests
         back = New Row With {.VectorNumber = 1, .Index = 5}
         RunCommand(New CommCommandReadBlock(mPort) With {.Block = back})
         Assert.Equal(packed.Value, back.Value)
+        Assert.Equal("BLCK,01,005,602,005" & vbCrLf, New CommCommandWriteBlock(mPort) With {.Block = packed, .IndexLength = 2}.Value)
+        RunCommand(New CommCommandWriteGeneric(mPort, "BLCK,1,006,-5" & vbCrLf))
+        back = New Row With {.VectorNumber = 1, .Index = 6}
+        RunCommand(New CommCommandReadBlock(mPort) With {.Block = back})
+        Assert.Equal(-5, back.Value)
     End Sub
 
     <Fact>
@@ -134,6 +139,19 @@ Public Class InstrumentsTests
         Assert.True(mPort.IsOpen())
         Assert.Equal("0A0B0C0D", RunCommand(New CommCommandGetMot(mPort, False, 4, &H1000)).Stream)
         Assert.Equal("7788", RunCommand(New CommCommandGetMot(mPort, False, 2, 0)).Stream)
+    End Sub
+
+    <Fact>
+    Public Sub WriteSetup_StepsOverOtherRecordsAndSendsALastRecordWithoutLineBreak()
+        CommCommandWriteSetup.Dont_TryBaud = True
+        Dim ws As New CommCommandWriteSetup(mPort, "S0030000FC" & vbCrLf & SetupText.TrimEnd())
+        Dim sends As Integer
+        AddHandler ws.ProgressChanged, Sub(s, e) sends += 1
+        Assert.True(Threading.Tasks.Task.Run(AddressOf ws.Start).Wait(TimeSpan.FromSeconds(30)), "the write did not end")
+        Assert.True(ws.Done)
+        Assert.Equal(2, sends)
+        Assert.Equal("7788", RunCommand(New CommCommandGetMot(mPort, False, 2, 0)).Stream)
+        CommCommandWriteSetup.Dont_TryBaud = False
     End Sub
 
     <Fact>

@@ -33,7 +33,7 @@ Public Class CommCommandHeadersSetEnabling
     End Sub
 
     Public Sub New(ByVal CommPort As CommPort)
-        MyBase.New(CommPort, "HEADERS GET ENABLING", "")
+        MyBase.New(CommPort, "HEADERS SET ENABLING", "")
         Me.TimeOut = 2500
         Me.ResponsePattern = "OK[\r\n]+"
     End Sub

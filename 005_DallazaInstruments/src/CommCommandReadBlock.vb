@@ -46,7 +46,7 @@ Public Class CommCommandReadBlock
     Public Sub New(ByVal CommPort As CommPort)
         MyBase.New(CommPort, "READ BLOCK", "")
         Me.TimeOut = 1000
-        Me.ResponsePattern = "RBLCK,(?<vector>\d{1,}),(?<row>\d{1,}),((\-)??)(?<block>\d{1,}),?(?<param>(\d{1,})?)\r\n"
+        Me.ResponsePattern = "RBLCK,(?<vector>\d{1,}),(?<row>\d{1,}),(?<block>-?\d{1,}),?(?<param>(\d{1,})?)\r\n"
     End Sub
 
 End Class

@@ -14,7 +14,7 @@ Public Class CommCommandWriteBlock
         Set(ByVal Value As Integer)
             ' Block must already be set, because the text is rebuilt from it here.
             m_IndexFormatString = New String("0"c, Value)
-            Me.mValue = "BLCK," & m_Block.VectorNumber.ToString().PadLeft(m_IndexFormatString.Length, "0"c) & "," & m_Block.Index.ToString().PadLeft(3, "0"c) & "," & m_Block.Value.ToString().PadLeft(3, "0"c) & vbCrLf
+            Me.Block = m_Block
         End Set
     End Property
 

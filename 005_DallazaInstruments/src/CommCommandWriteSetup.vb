@@ -38,6 +38,10 @@ Public Class CommCommandWriteSetup
                         ' example, Add = &H14 skips 46 chars.
                         StartPos = StartPos + Add * 2 + 6
                     End If
+                Else
+                    ' Any other record (a header or an end record) is stepped over whole.
+                    StartPos = SetupValue.IndexOf(vbLf, StartPos) + 1
+                    If StartPos = 0 Then StartPos = SetupValue.Length
                 End If
             Loop
         End If
@@ -217,6 +221,7 @@ Public Class CommCommandWriteSetup
             OldWriteAdd = -1
 
             Dim OpenFlash As Boolean
+            Dim Shifted As Boolean
 
             OpenFlash = False
 
@@ -236,8 +241,11 @@ Public Class CommCommandWriteSetup
                             ' InStr is 1-based, so StartPosRow - 1 chars is the line without
                             ' its CRLF.
                             StartPosRow = InStr(SetupValue.Substring(StartPos), vbCrLf, CompareMethod.Text)
+                            ' A last record with no CRLF runs to the end of the text.
+                            If StartPosRow = 0 Then StartPosRow = SetupValue.Length - StartPos + 1
                             If StartPosRow > 0 Then
                                 InResp = SetupValue.Substring(StartPos, StartPosRow - 1)
+                                Shifted = False
 
                                 If FromWrite > 0 Then
 
@@ -367,10 +375,11 @@ Public Class CommCommandWriteSetup
                         'make changes that adds the lenght for the 128k instruments
                         'F117102
                         If Not OutWaiting Then
-                            ' The shift is applied only while RetryCount is 5, on the first
-                            ' send of a record. A resend after a timeout reuses the already
-                            ' shifted text, so it is not shifted twice.
-                            If OpenFlash AndAlso RetryCount = 5 Then
+                            ' The shift is applied once, on the first send of a record. A
+                            ' resend after a timeout or a failed send reuses the already shifted
+                            ' text, so it is not shifted twice.
+                            If OpenFlash AndAlso Not Shifted Then
+                                Shifted = True
 
 
                                 'OLD WAY OF PROGRAMMING A DEVIDE

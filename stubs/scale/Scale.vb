@@ -215,7 +215,7 @@ Public Module Scale
             NumHeaders = m.Groups(1).Value
             Return "OK"
         End If
-        m = RegularExpressions.Regex.Match(c, "^BLCK,(\d+,\d+),(\d+(,\d+)?)$")
+        m = RegularExpressions.Regex.Match(c, "^BLCK,(\d+,\d+),(-?\d+(,\d+)?)$")
         If m.Success Then
             Blocks(m.Groups(1).Value) = m.Groups(2).Value
             Return "BLCKOK"
