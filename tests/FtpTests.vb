@@ -3,7 +3,10 @@ Imports System.Net
 Imports Dallaza
 Imports Xunit
 
-''' <summary>FTP against Debian's pyftpdlib on loopback, started here on a free port.</summary>
+''' <summary>
+''' FTP against Debian's pyftpdlib on loopback, started here on a free port. Its welcome after
+''' login is long, so the server sends it as a reply of several lines ("230-", then "230 ").
+''' </summary>
 Public Class FtpTests
     Implements IDisposable
 
@@ -14,7 +17,7 @@ Public Class FtpTests
 
     Public Sub New()
         mServer = Process.Start(New ProcessStartInfo("/usr/bin/python3",
-            String.Format("-m pyftpdlib -i 127.0.0.1 -p {0} -w -d {1} -u tester -P secret", mPort, mRoot)) With {
+            String.Format("-c ""{0}"" {1} {2}", ServerScript, mPort, mRoot)) With {
             .UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True})
         mServer.BeginErrorReadLine()
         mServer.BeginOutputReadLine()
@@ -30,6 +33,11 @@ Public Class FtpTests
             End Try
         Loop
     End Sub
+
+    Private Const ServerScript As String =
+        "import sys; from pyftpdlib import authorizers, handlers, servers; a = authorizers.DummyAuthorizer(); " &
+        "a.add_user('tester', 'secret', sys.argv[2], perm='elradfmwMT', msg_login='Welcome to the test server. ' * 4); " &
+        "handlers.FTPHandler.authorizer = a; servers.FTPServer(('127.0.0.1', int(sys.argv[1])), handlers.FTPHandler).serve_forever()"
 
     Public Shared Function FreePort() As Integer
         Dim l As New Sockets.TcpListener(IPAddress.Loopback, 0)
@@ -62,6 +70,7 @@ Public Class FtpTests
         ftp.FtpPutFile(local, "remote.bin", data.Length)
         Assert.Equal(data, File.ReadAllBytes(Path.Combine(mRoot, "remote.bin")))
         Dim back As String = local & ".back"
+        File.WriteAllBytes(back, New Byte(data.Length * 2) {})
         ftp.FtpGetFile("remote.bin", back, data.Length)
         Assert.Equal(data, File.ReadAllBytes(back))
         Assert.Contains("remote.bin", ftp.FileDet("remote.bin"))
@@ -78,6 +87,31 @@ Public Class FtpTests
         Assert.Empty(mErrors)
         ftp.Close()
         Assert.False(ftp.Connected)
+    End Sub
+
+    <Fact>
+    Public Sub ExpectedSizeTooLarge_OrALongSession_StillTransfers()
+        File.WriteAllText(Path.Combine(mRoot, "small.txt"), "abc")
+        Dim ftp As FTP = Connect("secret")
+        Dim dest As String = Path.Combine(NewFolder(), "small.txt")
+        Assert.True(Threading.Tasks.Task.Run(Sub() ftp.FtpGetFile("small.txt", dest, 1000)).Wait(TimeSpan.FromSeconds(10)), "the download did not end")
+        Assert.Equal("abc", File.ReadAllText(dest))
+        ' About 40,000 characters of replies before the upload.
+        For i As Integer = 1 To 1200
+            ftp.FtpCommand("NOOP")
+        Next
+        ftp.FtpPutFile(dest, "again.txt", 3)
+        Assert.Equal("abc", File.ReadAllText(Path.Combine(mRoot, "again.txt")))
+        Assert.Empty(mErrors)
+        ftp.Close()
+    End Sub
+
+    <Fact>
+    Public Sub WithoutAConnection_FileCommandsReturnFalse()
+        Dim ftp As New FTP(IPAddress.Loopback, FreePort())
+        Assert.False(ftp.DeleteFile("a"))
+        Assert.False(ftp.FolderOp("a"))
+        Assert.False(ftp.RenameFile("a", "b"))
     End Sub
 
     <Fact>

@@ -99,7 +99,7 @@ Public Class FTP
         End Try
     End Sub
     Protected Sub Dispose()
-        If Not mConnected Then Me.Close()
+        If mConnected Then Me.Close()
     End Sub
     '==== Basic Job: join the ftp server: 220 Serever replied here (*)
 
@@ -215,7 +215,8 @@ Public Class FTP
         mNetStream.Write(mBytes, 0, mBytes.Length)
         strTemp = GetResponse()
 
-        If (strTemp.Substring(0, 4) <> "230 ") Then
+        ' A "230-" reply is a welcome of several lines that ends in "230 ".
+        If (strTemp.Substring(0, 3) <> "230") Then
             '==== Incorrect passward, exit
             RaiseEvent ErrorOccured(EC.ServerRejectedPass, "Incorrect password! Server rejected password...")
             Exit Sub
@@ -314,9 +315,10 @@ Public Class FTP
                 mTCPData.ReceiveBufferSize = 16384
                 mDataStream = mTCPData.GetStream
             Catch exc As Exception
-                ' On failure a message box is shown and 0 is returned. 0 is also returned when not
-                ' connected.
+                ' On failure a message box is shown and the error goes on to the caller. 0 is
+                ' returned when not connected.
                 MsgBox(exc.Message, , "BibI")
+                Throw
             End Try
 
         End If
@@ -355,6 +357,8 @@ Public Class FTP
                     Do While intDown < BytesWillRec
                         ReDim mBytes(mTCPData.ReceiveBufferSize)
                         intBytesRec = mDataStream.Read(mBytes, 0, mTCPData.ReceiveBufferSize)
+                        ' The server closed the data connection before the expected size arrived.
+                        If intBytesRec = 0 Then Exit Do
                         ms.Write(mBytes, 0, intBytesRec)
                         intDown += intBytesRec
                         RaiseEvent Transferring(intDown, BytesWillRec)
@@ -364,6 +368,7 @@ Public Class FTP
                 mTCPData.Close()
             Catch exc As Exception
                 RaiseEvent ErrorOccured(EC.DownloadFailed, exc.ToString)
+                mTCPData.Close()
             End Try
         Else
             RaiseEvent ErrorOccured(EC.InvalidFileLength, "Invalid file length!")
@@ -380,6 +385,7 @@ Public Class FTP
                 ReDim mBytes(CInt(FileLen(strFN)))
                 Dim bb As IO.FileStream = File.OpenRead(strFN)
                 intBytesRec = bb.Read(mBytes, 0, FileLen(strFN))
+                bb.Close()
                 sendSize = 16384
                 Do While intSent < mBytes.Length
                     If (mBytes.Length - intSent) < 16384 Then
@@ -415,6 +421,7 @@ Public Class FTP
                 ReDim mBytes(CInt(FileLen(strFN)))
                 Dim bb As IO.FileStream = File.OpenRead(strFN)
                 intBytesRec = bb.Read(mBytes, 0, FileLen(strFN))
+                bb.Close()
                 ' The array holds one byte more than the file, so Length - 1 writes exactly the
                 ' file's bytes.
                 ms.Write(mBytes, 0, mBytes.Length - 1)
@@ -484,7 +491,8 @@ Public Class FTP
                 ' intSize 0 reads until the server closes the data connection.
                 ms = OtherPortGet(intDatPort, intSize)
                 aaa = ms.ToArray
-                Dim bb As IO.FileStream = File.OpenWrite(strDest)
+                ' Create truncates a longer file that is already there.
+                Dim bb As IO.FileStream = File.Create(strDest)
                 bb.Write(aaa, 0, aaa.Length)
                 bb.Close()
                 FtpGetFile = ms
@@ -512,7 +520,7 @@ Public Class FTP
             End If
             Try
                 Dim strR As String
-                Dim pSpace, dSet As Short
+                Dim pSpace, dSet As Integer
                 strR = FtpCommand("TYPE I")
                 ' The data connection must be open before STOR so the server has somewhere to
                 ' accept the upload.
@@ -618,6 +626,7 @@ Public Class FTP
             Catch exc As Exception
 
                 RaiseEvent ErrorOccured(EC.DownloadFailed, exc.ToString)
+                mTCPData.Close()
             End Try
         Else
             RaiseEvent ErrorOccured(EC.InvalidFileLength, "Invalid file length!")
@@ -627,24 +636,24 @@ Public Class FTP
     Public Function FolderOp(ByVal cName As String, Optional ByVal bCreate As Boolean = True) As Boolean
         If bCreate Then
             ' MKD succeeds only on 257, RMD only on 250.
-            Return (FtpCommand("MKD " & cName).Substring(0, 4) = "257 ")
+            Return FtpCommand("MKD " & cName).StartsWith("257 ")
         Else
-            Return (FtpCommand("RMD " & cName).Substring(0, 4) = "250 ")
+            Return FtpCommand("RMD " & cName).StartsWith("250 ")
         End If
 
     End Function
     Public Function RenameFile(ByVal cOldName As String, ByVal cNewName As String) As Boolean
         Dim result As Boolean
-        result = (FtpCommand("RNFR " & cOldName).Substring(0, 4) = "350 ")
+        result = FtpCommand("RNFR " & cOldName).StartsWith("350 ")
         ' And evaluates both sides, so RNTO is sent even when RNFR did not get 350. The result is
         ' True only when both replies match.
-        result = result And (FtpCommand("RNTO " & cNewName).Substring(0, 4) = "250 ")
+        result = result And FtpCommand("RNTO " & cNewName).StartsWith("250 ")
         Return result
     End Function
     Public Function DeleteFile(ByVal cFileName As String) As Boolean
         Dim result As Boolean
         ' DELE counts as done only on 250.
-        result = (FtpCommand("DELE " & cFileName).Substring(0, 4) = "250 ")
+        result = FtpCommand("DELE " & cFileName).StartsWith("250 ")
         Return result
     End Function
 End Class

@@ -45,6 +45,7 @@ Public Class Help
             ' Open the file into dialog
             Dim dialog As New FHtmlHelp(title, HelpFile)
             dialog.ShowDialog()
+            dialog.Dispose()
         End If
     End Sub
 
