@@ -65,6 +65,51 @@ Public Class CommunicationTests
     End Sub
 
     <Fact>
+    Public Sub Open_ReportsWhetherThePortOpened()
+        Dim p As SerialPort = mScale.NewPort()
+        Assert.True(p.Open())
+        p.Close()
+        Dim none As New SerialPort(0, 9600, 8, Rs232.DataParity.Parity_None, Rs232.DataStopBit.StopBit_1, "127.0.0.1", FtpTests.FreePort())
+        Assert.False(none.Open())
+    End Sub
+
+    <Fact>
+    Public Sub Read_TakesNoMoreThanAsked_AndLeavesTheRestWaiting()
+        ' The stand-in serves one connection at a time.
+        mPort.Close()
+        Dim rs As New Rs232 With {.Port = 0, .IPAddress = "127.0.0.1", .TCPPort = mScale.Port}
+        rs.Open()
+        rs.Write("VER" & vbCrLf)
+        Threading.Thread.Sleep(300)
+        Assert.Equal(4, rs.Read(4))
+        Assert.Equal("VER,", rs.InputStreamString)
+        Assert.Equal(18, rs.Read(100))
+        Assert.Equal("DEMOSCL,01,02,03" & vbCrLf, rs.InputStreamString)
+        rs.Close()
+    End Sub
+
+    ''' <summary>Runs a write that fails; it must end within seconds and return False.</summary>
+    Private Shared Sub FailsWithinSeconds(ByVal write As Func(Of Boolean))
+        Dim t As Threading.Tasks.Task(Of Boolean) = Threading.Tasks.Task.Run(write)
+        Assert.True(t.Wait(TimeSpan.FromSeconds(10)), "the write did not end")
+        Assert.False(t.Result)
+    End Sub
+
+    <Fact>
+    Public Sub Writes_EndWhenEveryTryThrows()
+        FailsWithinSeconds(Function() mPort.Write(New CommCommand(mPort, "WIDE", ChrW(&H4E2D) & vbCrLf)))
+        ' With a COM port number the writes go to the serial functions, which are missing here
+        ' and throw each time.
+        mPort.Port232.Port = 1
+        Try
+            FailsWithinSeconds(Function() mPort.Write(New Byte() {65}))
+            FailsWithinSeconds(Function() mPort.Write("A"))
+        Finally
+            mPort.Port232.Port = 0
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Purge_OverTcp_SucceedsWhileOpen()
         Assert.True(mPort.Purge())
         mPort.Close()

@@ -54,7 +54,7 @@ Public Class Rs232
     Private Declare Function CloseHandle Lib "kernel32.dll" (ByVal hObject As Integer) As Integer
     Private Declare Function CreateEvent Lib "kernel32.dll" Alias "CreateEventA" (ByVal lpEventAttributes As Integer, ByVal bManualReset As Integer, ByVal bInitialState As Integer, ByVal lpName As String) As Integer
     Private Declare Function CreateFile Lib "kernel32.dll" Alias "CreateFileA" (ByVal lpfilename As String, ByVal dWDesiredAccess As Integer, ByVal dwShareMode As Integer, ByVal lpSecurityAttributes As Integer, ByVal dWCreationDisposition As Integer, ByVal dwFlagAndAttributes As Integer, ByVal hTemplateFile As Integer) As Integer
-    Private Declare Function EscapeCommFunction Lib "kernel32.dll" (ByVal hFile As Integer, ByVal ifunc As Long) As Boolean
+    Private Declare Function EscapeCommFunction Lib "kernel32.dll" (ByVal hFile As Integer, ByVal ifunc As Integer) As Boolean
     Private Declare Function FormatMessage Lib "kernel32.dll" Alias "FormatMessageA" (ByVal dwFlags As Integer, ByVal lpSource As Integer, ByVal dwMessageId As Integer, ByVal dwLanguage As Integer, ByVal lpBuffer As String, ByVal nSize As Integer, ByVal Arguments As Integer) As Integer
     Private Declare Function FormatMessage Lib "kernel32" Alias "FormatMessageA" (ByVal dwFlags As Integer, ByVal lpSource As Integer, ByVal dwMessageId As Integer, ByVal dwLanguageID As Integer, ByVal lpBuffer As StringBuilder, ByVal nSize As Integer, ByVal Arguments As Integer) As Integer
     Declare Function GetCommModemStatus Lib "kernel32.dll" (ByVal hFile As Integer, ByRef lpModemStatus As Integer) As Boolean
@@ -95,6 +95,7 @@ Public Class Rs232
         Dim XOffChar As Byte
         Dim ErrorChar As Byte
         Dim EofChar As Byte
+        Dim EvtChar As Byte
         Dim wReserved32 As Int16
     End Structure
 
@@ -619,6 +620,9 @@ Public Class Rs232
                     End If
 
                 Catch ee As Exception
+                    ' The port is released, so it stays free and IsOpen reports it closed.
+                    CloseHandle(mhRS)
+                    mhRS = -1
                     InsertLog("Unable to set COM" & miPort.ToString & vbCrLf)
                     Throw New CIOChannelException("Unable to set COM" & miPort.ToString)
                 End Try
@@ -669,6 +673,7 @@ Public Class Rs232
                 mSocket.Blocking = True
             Else
                 mhRS = -1
+                mSocket.Close()
                 InsertLog("Connection with server failed. IP: " & mIPAddress & " Port: " & mTCPPort.ToString & vbCrLf)
                 Throw New CIOChannelException("Connection error")
             End If
@@ -872,11 +877,11 @@ Public Class Rs232
         Else
             If CheckServerConnection() Then
                 Try
-                    ' The socket path never waits: it takes only what has already arrived and
-                    ' returns 0 otherwise. Timeout and RxTxTimeout play no part here, and
-                    ' Bytes2Read only sizes the buffer.
+                    ' The socket path never waits: it takes only what has already arrived, at most
+                    ' Bytes2Read bytes, and returns 0 otherwise. Timeout and RxTxTimeout play no
+                    ' part here.
                     If mSocket.Available > 0 Then
-                        NBytesRead = mSocket.Receive(mabtRXbuf, mSocket.Available, SocketFlags.None)
+                        NBytesRead = mSocket.Receive(mabtRXbuf, Math.Min(mSocket.Available, Bytes2Read), SocketFlags.None)
                     Else
                         NBytesRead = 0
                     End If
@@ -1347,10 +1352,10 @@ Public Class Rs232
             ptr = Marshal.AllocHGlobal(need + 1)
             ret = EnumPorts("", 2, ptr, need, need, inum)
             If ret Then
-                ReDim Retval(0 To inum)
+                ReDim Retval(0 To inum - 1)
                 Dim tmpPtr As IntPtr = ptr
                 Dim i As Integer
-                For i = 0 To inum
+                For i = 0 To inum - 1
                     Try
                         Retval(i) = CType(Marshal.PtrToStructure(tmpPtr, GetType(PORT_INFO_2)), PORT_INFO_2).pPortName
 

@@ -166,6 +166,7 @@ Public Class SerialPort
         Catch ex As Exception
             State = CommPortState.Closed
         End Try
+        Return IsOpen()
 
     End Function
 
@@ -175,6 +176,7 @@ Public Class SerialPort
         ' Base state is closed even if rs.Close then fails.
         MyBase.Close()
         rs.Close()
+        Return True
 
     End Function
 
@@ -332,9 +334,11 @@ Public Class SerialPort
 
                 Catch ex As Exception
 
-                    ' An exception retries the same fragment after 10 ms without counting toward
-                    ' the failure limit.
+                    ' An exception retries the same fragment after 10 ms and counts toward the
+                    ' failure limit.
                     Thread.Sleep(10)
+                    delay += 1
+                    If delay > 3 Then Exit While
 
                 End Try
 
@@ -371,8 +375,10 @@ Public Class SerialPort
 
                 Catch ex As Exception
 
-                    ' Retries continue every 10 ms while rs.Write throws, with no limit.
+                    ' Retries continue every 10 ms while rs.Write throws, at most 10 times.
                     Thread.Sleep(10)
+                    delay += 1
+                    If delay > 10 Then Exit While
 
                 End Try
 
@@ -399,6 +405,8 @@ Public Class SerialPort
                     End If
                 Catch ex As Exception
                     Thread.Sleep(10)
+                    delay += 1
+                    If delay > 10 Then Exit While
                 End Try
             End While
         End If
