@@ -268,7 +268,8 @@ Public Class FMainJobsTests
         lines(1) = "12;Net %5.2f kg;Netto sempre troppo lungo"
         lines(4) = "15;Print %d copies;Stampa copie"
         lines(5) = "6;Ticket;Чек"
-        IO.File.WriteAllLines(file, lines, Encoding.GetEncoding(1251))
+        ' Text 3 has no line left in the file.
+        IO.File.WriteAllLines(file, lines.Where(Function(l, i) i <> 3), Encoding.GetEncoding(1251))
         Using closer As New DialogCloser()
             closer.OnDialog = Sub(d) If d.GetType().Name.Contains("Dialog") Then ChooseFile(f.OpenFileDialog1, file)
             f.btnImport.PerformClick()
@@ -277,6 +278,7 @@ Public Class FMainJobsTests
         End Using
         Assert.Equal("Вес", f.ListBox2.Items(0))
         Assert.Equal("Netto sempre troppo lungo", f.ListBox2.Items(1))
+        Assert.Equal("", f.ListBox2.Items(3))
         Assert.Equal({0, 2, 1, 1, 2, 0, 2}, Flags().Take(7).ToArray())
     End Sub
 
@@ -299,6 +301,27 @@ Public Class FMainJobsTests
                 Assert.Equal("CustomLangTools|10 warning(s) found!", seen.Last())
                 Assert.Equal("Peso", f.ListBox2.Items(0))
                 Assert.Equal("DEMOSCL Ver:01.03.00", f.StatusBar1.Text)
+            Finally
+                Dim back As New Rs232 With {.Port = 0, .IPAddress = "127.0.0.1", .TCPPort = mFixture.Scale.Port}
+                back.SerializePort("Port.xml")
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub New_OnAScaleWithoutEnglish_StartsFromItsFirstLanguage()
+        Using other As New ScaleStandIn()
+            other.Send("LANGCODE,0,GB")
+            other.Send("LANGCODE,2,EN")
+            Dim port As New Rs232 With {.Port = 0, .IPAddress = "127.0.0.1", .TCPPort = other.Port}
+            port.SerializePort("Port.xml")
+            Try
+                Click(f.ToolStripButton2, DialogResult.No)
+                Assert.Equal(2, f.cmbLanguages.SelectedIndex)
+                other.Send("LANGCODE,2,RU")
+                Click(f.ToolStripButton2, DialogResult.No)
+                Assert.Equal(0, f.cmbLanguages.SelectedIndex)
+                Assert.Equal("Weight", f.ListBox1.Items(0))
             Finally
                 Dim back As New Rs232 With {.Port = 0, .IPAddress = "127.0.0.1", .TCPPort = mFixture.Scale.Port}
                 back.SerializePort("Port.xml")
@@ -430,6 +453,8 @@ Public Class FMainRulesTests
         Assert.Equal("plain é", CText.ToUnicode("plain é"))
         Assert.Equal("plain", CText.FromUnicode("plain"))
         Assert.Equal("", CText.FromUnicode(Chr(2) & "A"))
+        ' Bytes 20 00 01 01: a zero byte next to a byte 1 comes back in its place.
+        Assert.Equal(" " & ChrW(&H101), CText.FromUnicode(CText.ToUnicode(" " & ChrW(&H101))))
     End Sub
 
     <Fact>

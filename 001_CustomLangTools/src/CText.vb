@@ -29,13 +29,13 @@ Public Class CText
         If bUnicode = True Then
             strRet = ""
             For iIndex = 0 To btData.Length - 1
-                ' Bytes 0, 1 and 2 act as markers, so 1 and 2 are doubled and 0 becomes a single
-                ' Chr(1); FromUnicode reverses this. For example, "中" (U+4E2D) gives bytes 2D 4E
-                ' and returns Chr(2) & "-N".
+                ' Bytes 0, 1 and 2 act as markers: 0 becomes Chr(1) & Chr(1), 1 becomes Chr(1) &
+                ' Chr(2) and 2 is doubled; FromUnicode reverses this. For example, "中" (U+4E2D)
+                ' gives bytes 2D 4E and returns Chr(2) & "-N".
                 If btData(iIndex) = 1 Then
-                    strCon = Chr(1) & Chr(1)
+                    strCon = Chr(1) & Chr(2)
                 ElseIf btData(iIndex) = 0 Then
-                    strCon = Chr(1)
+                    strCon = Chr(1) & Chr(1)
                 ElseIf btData(iIndex) = 2 Then
                     strCon = Chr(2) & Chr(2)
                 Else
@@ -107,7 +107,8 @@ Public Class CText
                     iCount += 1
                     iIndex += 1
                 ElseIf Asc(str.Substring(iIndex, 1)) = 1 Then
-                    If iIndex < str.Length - 1 AndAlso Asc(str.Substring(iIndex + 1, 1)) = 1 Then
+                    ' Chr(1) takes the next char along: Chr(2) gives byte 1, any other byte 0.
+                    If iIndex < str.Length - 1 AndAlso Asc(str.Substring(iIndex + 1, 1)) = 2 Then
                         ReDim Preserve btString(iCount)
                         btString(iCount) = Asc(str.Substring(iIndex, 1))
                         iCount += 1
@@ -116,7 +117,7 @@ Public Class CText
                         ReDim Preserve btString(iCount)
                         btString(iCount) = 0
                         iCount += 1
-                        iIndex += 1
+                        iIndex += 2
                     End If
                 ElseIf Asc(str.Substring(iIndex, 1)) = 2 Then
                     If iIndex < str.Length - 1 AndAlso Asc(str.Substring(iIndex + 1, 1)) = 2 Then

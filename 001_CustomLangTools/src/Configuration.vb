@@ -75,8 +75,11 @@ Public Class Configuration
 
                 ' Use the Deserialize method to restore the object's state with
                 ' data from the XML document. 
-                cfg = DirectCast(xs.Deserialize(srFile), Configuration)
-                srFile.Close()
+                Try
+                    cfg = DirectCast(xs.Deserialize(srFile), Configuration)
+                Finally
+                    srFile.Close()
+                End Try
                 ' Return a reference to the new instance
                 Return cfg
             Else

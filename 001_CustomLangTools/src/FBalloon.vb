@@ -85,6 +85,8 @@ Public Class FBalloon
         ' border.
         g.DrawPath(p, gr)
         g.FillPath(Brushes.LemonChiffon, gr)
+        p.Dispose()
+        gr.Dispose()
 
     End Sub
 

@@ -23,8 +23,8 @@ Public Class FError
     ''' </summary>
     Public Sub Apri(ByVal e As System.Threading.ThreadExceptionEventArgs)
         Try
-            ' Gives a leading CR, the message, then two CRs before the stack trace.
-            mMessage = String.Format("{0}{1}{0}{0}{2}", Chr(13), e.Exception.Message, e.Exception.StackTrace)
+            ' Gives a leading line break, the message, then two line breaks before the stack trace.
+            mMessage = String.Format("{0}{1}{0}{0}{2}", vbCrLf, e.Exception.Message, e.Exception.StackTrace)
             mCaption = String.Format("An error of type '{0}' has occured in {1}:", e.Exception.GetType.ToString, Dallaza.Product.ProductName)
         Catch
             bCanContinue = False
@@ -83,7 +83,7 @@ Public Class FError
             'Now create the zip file and ask to send it
             myConfig = Configuration.DeSerializeConfiguration
             With New dnzip102interop.CGZipFilesClass
-                .ZipFileName = Application.StartupPath & "\Error" & Date.Now.ToString("yyyyMMddhhmmss") & ".zip"
+                .ZipFileName = Application.StartupPath & "\Error" & Date.Now.ToString("yyyyMMddHHmmss") & ".zip"
                 .AddFile(Application.StartupPath & "\Configuration.xml")
                 .AddFile(Application.StartupPath & "\Port.xml")
                 .AddFile(Application.StartupPath & "\LastException.xml")

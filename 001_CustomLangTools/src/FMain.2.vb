@@ -633,13 +633,15 @@ Partial Public Class FMain
             SplitLang = ComLang.Languages.Split(";"c)
 
             ReDim Codepages(SplitLang.Length - 2)
+            ' Without an "EN" entry the first language is the default.
+            DefaultLang = 0
 
             For i = 1 To SplitLang.Length - 1
                 SplitResult = SplitLang(i).Split(","c)
                 cmbLanguages.Items.Add(SplitResult(1))
                 Codepages(i - 1) = CType(Val(SplitResult(2)), Integer)
-                ' With several "EN" entries the last one wins. With none, DefaultLang and
-                ' DefaultCodePage keep their previous values.
+                ' With several "EN" entries the last one wins. With none, DefaultCodePage keeps
+                ' its previous value.
                 If SplitResult(0) = "EN" Then
                     DefaultLang = i - 1
                     DefaultCodePage = SplitResult(2)

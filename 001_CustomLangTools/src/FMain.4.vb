@@ -359,6 +359,7 @@ Partial Public Class FMain
 
                 Return True
             Catch ex As Exception
+                If ProjectFile IsNot Nothing Then ProjectFile.Close()
                 MessageBox.Show(ex.Message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return False
             End Try
@@ -731,6 +732,8 @@ Partial Public Class FMain
 
                         cnt += 1
                     End While
+                    ' No matching line: the translation stays empty.
+                    If cnt >= fLines Then tmpString = ""
                     ListBox2.Items.Add(tmpString)
                 Next
 

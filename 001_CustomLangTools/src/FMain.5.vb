@@ -466,6 +466,7 @@ Partial Public Class FMain
 		found = False
 		dlg.ShowDialog(Me)
 		index2 = dlg.Index
+		dlg.Dispose()
 		' A negative Index from the dialog skips the search.
 		If dlg.Index >= 0 Then
 			For index = 0 To ListBox2.Items.Count - 1

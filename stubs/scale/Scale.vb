@@ -171,6 +171,11 @@ Public Module Scale
             AnswersLeft = CInt(m.Groups(1).Value)
             Return Nothing
         End If
+        m = RegularExpressions.Regex.Match(c, "^LANGCODE,(\d),(\w\w)$")
+        If m.Success Then
+            Languages(CInt(m.Groups(1).Value))(0) = m.Groups(2).Value
+            Return Nothing
+        End If
         m = RegularExpressions.Regex.Match(c, "^TSECT(\d\d)$")
         If m.Success Then
             Dim i As Integer = CInt(m.Groups(1).Value)
