@@ -292,20 +292,27 @@ Public Class FMainJobsTests
         Assert.Equal("CustomLangTools|Versions check successfully!", seen.Last())
 
         Using other As New ScaleStandIn("DEMOSCL,01,03,00")
-            Dim port As New Rs232 With {.Port = 0, .IPAddress = "127.0.0.1", .TCPPort = other.Port}
-            port.SerializePort("Port.xml")
-            Try
-                OpenProject(file)
-                seen = Click(f.btnVerify, DialogResult.Yes, DialogResult.OK, DialogResult.OK)
-                Assert.StartsWith("CustomLangTools|Saved version in the file does not match", seen(1))
-                Assert.Equal("CustomLangTools|10 warning(s) found!", seen.Last())
-                Assert.Equal("Peso", f.ListBox2.Items(0))
-                Assert.Equal("DEMOSCL Ver:01.03.00", f.StatusBar1.Text)
-            Finally
-                Dim back As New Rs232 With {.Port = 0, .IPAddress = "127.0.0.1", .TCPPort = mFixture.Scale.Port}
-                back.SerializePort("Port.xml")
-            End Try
+            WithScale(other, Sub()
+                                 OpenProject(file)
+                                 seen = Click(f.btnVerify, DialogResult.Yes, DialogResult.OK, DialogResult.OK)
+                                 Assert.StartsWith("CustomLangTools|Saved version in the file does not match", seen(1))
+                                 Assert.Equal("CustomLangTools|10 warning(s) found!", seen.Last())
+                                 Assert.Equal("Peso", f.ListBox2.Items(0))
+                                 Assert.Equal("DEMOSCL Ver:01.03.00", f.StatusBar1.Text)
+                             End Sub)
         End Using
+    End Sub
+
+    ''' <summary>Runs a job with Port.xml pointing at another stand-in, then points it back.</summary>
+    Private Sub WithScale(ByVal other As ScaleStandIn, ByVal job As Action)
+        Dim port As New Rs232 With {.Port = 0, .IPAddress = "127.0.0.1", .TCPPort = other.Port}
+        port.SerializePort("Port.xml")
+        Try
+            job()
+        Finally
+            Dim back As New Rs232 With {.Port = 0, .IPAddress = "127.0.0.1", .TCPPort = mFixture.Scale.Port}
+            back.SerializePort("Port.xml")
+        End Try
     End Sub
 
     <Fact>
@@ -313,19 +320,14 @@ Public Class FMainJobsTests
         Using other As New ScaleStandIn()
             other.Send("LANGCODE,0,GB")
             other.Send("LANGCODE,2,EN")
-            Dim port As New Rs232 With {.Port = 0, .IPAddress = "127.0.0.1", .TCPPort = other.Port}
-            port.SerializePort("Port.xml")
-            Try
-                Click(f.ToolStripButton2, DialogResult.No)
-                Assert.Equal(2, f.cmbLanguages.SelectedIndex)
-                other.Send("LANGCODE,2,RU")
-                Click(f.ToolStripButton2, DialogResult.No)
-                Assert.Equal(0, f.cmbLanguages.SelectedIndex)
-                Assert.Equal("Weight", f.ListBox1.Items(0))
-            Finally
-                Dim back As New Rs232 With {.Port = 0, .IPAddress = "127.0.0.1", .TCPPort = mFixture.Scale.Port}
-                back.SerializePort("Port.xml")
-            End Try
+            WithScale(other, Sub()
+                                 Click(f.ToolStripButton2, DialogResult.No)
+                                 Assert.Equal(2, f.cmbLanguages.SelectedIndex)
+                                 other.Send("LANGCODE,2,RU")
+                                 Click(f.ToolStripButton2, DialogResult.No)
+                                 Assert.Equal(0, f.cmbLanguages.SelectedIndex)
+                                 Assert.Equal("Weight", f.ListBox1.Items(0))
+                             End Sub)
         End Using
     End Sub
 
