@@ -215,7 +215,7 @@ Partial Public Class FMain
                 m_ver.Read(m_SC)
 
                 ' A blank reply counts as no answer and is retried.
-                If m_ver.a.Trim <> "" Then
+                If m_ver.Answer.Trim <> "" Then
 
                     Tentativi = 0
 

@@ -8,7 +8,7 @@ Public Class Version
     Private mSetup As Boolean
     Public Retry As Integer = 3
     ''' <summary>The raw answer, "" when none came.</summary>
-    Public a As String = ""
+    Public Answer As String = ""
     Public Firmware_Name As String = ""
     Public Firmware_Release As String = ""
     Public Firmware_SubRelease As String = ""
@@ -20,7 +20,7 @@ Public Class Version
     End Sub
 
     Public Sub Read(ByVal port As CommPort)
-        a = ""
+        Answer = ""
         For i As Integer = 1 To Math.Max(1, Retry)
             Dim cmd As CommCommand = If(mSetup, CType(New CommCommandVers(port), CommCommand), New CommCommandVer(port))
             cmd.Start()
@@ -28,11 +28,11 @@ Public Class Version
                 Threading.Thread.Sleep(5)
             Loop
             If cmd.LastException.Number = 0 Then
-                a = cmd.Response
+                Answer = cmd.Response
                 Exit For
             End If
         Next
-        Dim m = System.Text.RegularExpressions.Regex.Match(a, "VER,(?<name>[^,\r\n]*),(?<rr>\d\d),(?<ss>\d\d),(?<bb>\d\d)")
+        Dim m = System.Text.RegularExpressions.Regex.Match(Answer, "VER,(?<name>[^,\r\n]*),(?<rr>\d\d),(?<ss>\d\d),(?<bb>\d\d)")
         If m.Success Then
             Firmware_Name = m.Groups("name").Value
             Firmware_Release = m.Groups("rr").Value
