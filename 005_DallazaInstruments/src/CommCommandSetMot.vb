@@ -81,8 +81,7 @@ Public Class CommCommandSetMot
 
             Dim checksum As Integer = CheckSumMot.Calculate(s0 & s1 & m_Stream)
 
-            ' Hex converts the numeric string back, giving the same digits as Hex(checksum).
-            s2 = Hex(checksum.ToString).PadLeft(2, "0"c)
+            s2 = Hex(checksum).PadLeft(2, "0"c)
 
             Me.mValue = "S2" & s0 & s1 & m_Stream & s2 & vbCrLf
 
@@ -192,7 +191,7 @@ Public Class CommCommandGetMot
 
             Dim checksum As Integer = CheckSumMot.Calculate(s0 & s1 & s3)
 
-            s2 = Hex(checksum.ToString).PadLeft(2, "0"c)
+            s2 = Hex(checksum).PadLeft(2, "0"c)
 
             Me.mValue = "G2" & s0 & s1 & s3 & s2 & vbCrLf
             ' The reply may start with G2 or S2.

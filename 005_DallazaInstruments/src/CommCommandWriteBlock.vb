@@ -53,11 +53,11 @@ Public Class CommCommandWriteBlock
     ''' <summary>
     ''' 600 matches the fixed base that CommCommandReadBlock uses to unpack.
     ''' </summary>
-    Public Sub New(ByVal CommPort As CommPort, Optional ByVal param_blocl_start As Integer = 600)
+    Public Sub New(ByVal CommPort As CommPort, Optional ByVal param_block_start As Integer = 600)
         MyBase.New(CommPort, "WRITE BLOCK", "")
         Me.TimeOut = 1000
         Me.ResponsePattern = "BLCKOK\r\n"
-        m_ParameterPrintBlocksStart = param_blocl_start
+        m_ParameterPrintBlocksStart = param_block_start
     End Sub
 
 End Class

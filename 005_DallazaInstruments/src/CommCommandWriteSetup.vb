@@ -11,32 +11,32 @@ Public Class CommCommandWriteSetup
     ''' as S2 records, each "S2" + 2-digit count + 6-digit address + data + checksum + CRLF.
     ''' </summary>
     Public Function GetStartPos(ByVal FromAdd As Integer) As Integer
-        Dim S20 As Integer
-        Dim I As Boolean
-        Dim Add As Integer
+        Dim RecordAddress As Integer
+        Dim Searching As Boolean
+        Dim ByteCount As Integer
         Dim StartPos As Integer
 
         StartPos = 0
-        I = True
+        Searching = True
 
         ' With FromAdd zero or less the result is 0, so writing starts with the first record.
         If FromAdd > 0 Then
-            Do While I
+            Do While Searching
                 If SetupValue.Substring(StartPos, 2) = "S2" Then
-                    Add = CInt("&H" & SetupValue.Substring(StartPos + 2, 2))
-                    S20 = CInt("&H" & SetupValue.Substring(StartPos + 4, 6))
+                    ByteCount = CInt("&H" & SetupValue.Substring(StartPos + 2, 2))
+                    RecordAddress = CInt("&H" & SetupValue.Substring(StartPos + 4, 6))
                     ' The count includes 3 address bytes and 1 checksum byte, so a record
-                    ' holds Add - 4 data bytes starting at S20.
-                    If FromAdd >= S20 AndAlso FromAdd < S20 + Add - 4 Then
+                    ' holds ByteCount - 4 data bytes starting at RecordAddress.
+                    If FromAdd >= RecordAddress AndAlso FromAdd < RecordAddress + ByteCount - 4 Then
                         ' Skips "S2", the count and the address (10 chars), then 2 chars per
-                        ' byte. For example, with S20 = &H1000 and FromAdd = &H1005, the
+                        ' byte. For example, with RecordAddress = &H1000 and FromAdd = &H1005, the
                         ' result is the record start + 20.
-                        StartPos = StartPos + (FromAdd - S20) * 2 + 10
-                        I = False
+                        StartPos = StartPos + (FromAdd - RecordAddress) * 2 + 10
+                        Searching = False
                     Else
-                        ' Moves to the next record: 4 + Add*2 chars plus the CRLF. For
-                        ' example, Add = &H14 skips 46 chars.
-                        StartPos = StartPos + Add * 2 + 6
+                        ' Moves to the next record: 4 + ByteCount*2 chars plus the CRLF. For
+                        ' example, ByteCount = &H14 skips 46 chars.
+                        StartPos = StartPos + ByteCount * 2 + 6
                     End If
                 Else
                     ' Any other record (a header or an end record) is stepped over whole.
@@ -58,7 +58,6 @@ Public Class CommCommandWriteSetup
         Dim CloseCom As Boolean
         Dim InResp As String
         Dim InCom As String
-        Dim S20 As String = ""
         Dim InWait As Boolean
         Dim OutWaiting As Boolean
         Dim TimeStart As Double
@@ -87,7 +86,6 @@ Public Class CommCommandWriteSetup
         Dim Ver As CommCommandVer
         Dim HighBaud As CommCommandSetHighBaudRate
 
-        Dim I As Boolean
 
 
         InResp = ""
@@ -95,7 +93,6 @@ Public Class CommCommandWriteSetup
         InWait = False
         SendSetup = True
         OutWaiting = False
-        I = True
 
         RetryCount = 5
 
@@ -163,7 +160,6 @@ Public Class CommCommandWriteSetup
 
 
         'exit after x times
-        S20 = ""
 
         Dim CounterCommand As Integer
         Dim SetupOpen As CommCommandSetSetupFlashArea
@@ -189,7 +185,7 @@ Public Class CommCommandWriteSetup
 
             Dim StartPosRow As Integer
             Dim AddString As String
-            Dim AddStrLen As Integer
+            Dim RecordAddress As Integer
             Dim OldWriteAdd As Integer
 
             StartPos = 0
@@ -220,10 +216,10 @@ Public Class CommCommandWriteSetup
 
             OldWriteAdd = -1
 
-            Dim OpenFlash As Boolean
+            Dim RamAreaOpen As Boolean
             Dim Shifted As Boolean
 
-            OpenFlash = False
+            RamAreaOpen = False
 
 
             If InWait Then
@@ -324,11 +320,11 @@ Public Class CommCommandWriteSetup
                                 ' comprised of the Setup EEPROM address.
                                 AddString = InResp.Substring(4, 6)
 
-                                AddStrLen = CInt("&H" & AddString)
+                                RecordAddress = CInt("&H" & AddString)
 
                                 ' A record past ToWrite needs the RAM area opened once. There
                                 ' are at most 5 tries, with 200 ms between failures.
-                                If AddStrLen > ToWrite AndAlso Not OpenFlash Then
+                                If RecordAddress > ToWrite AndAlso Not RamAreaOpen Then
                                     Dim re As Integer = 5
 
                                     Do
@@ -348,7 +344,7 @@ Public Class CommCommandWriteSetup
 
 
                                     If RamOpen.LastException.Number = 0 Then
-                                        OpenFlash = True
+                                        RamAreaOpen = True
                                     Else
                                         ' Leaving here keeps m_Done False, so CloseArea is not
                                         ' called.
@@ -369,7 +365,7 @@ Public Class CommCommandWriteSetup
                     End If
 
                     If InResp <> "" Then
-                        Dim newrespnse As String
+                        Dim ExpectedResponse As String
                         Dim ioresponse As String
 
                         'make changes that adds the lenght for the 128k instruments
@@ -378,7 +374,7 @@ Public Class CommCommandWriteSetup
                             ' The shift is applied once, on the first send of a record. A
                             ' resend after a timeout or a failed send reuses the already shifted
                             ' text, so it is not shifted twice.
-                            If OpenFlash AndAlso Not Shifted Then
+                            If RamAreaOpen AndAlso Not Shifted Then
                                 Shifted = True
 
 
@@ -417,18 +413,18 @@ Public Class CommCommandWriteSetup
                             TimeStart = Microsoft.VisualBasic.DateAndTime.Timer()
                         End If
 
-                        newrespnse = ""
+                        ExpectedResponse = ""
 
                         Dim sp As SerialPort = mCommPort
 
                         ' On an RS-485 address the OK is prefixed by that address in 2 digits.
                         ' For example, address 3 expects "03OK" + CRLF.
-                        If sp.Port232.Address485 >= 0 Then newrespnse = Format(sp.Port232.Address485, "00")
-                        newrespnse = newrespnse & "OK" & vbCrLf
+                        If sp.Port232.Address485 >= 0 Then ExpectedResponse = Format(sp.Port232.Address485, "00")
+                        ExpectedResponse = ExpectedResponse & "OK" & vbCrLf
 
                         ' The accumulated reply must equal the expected text exactly; any
                         ' other text leads to a resend after the timeout.
-                        If InCom = newrespnse Then
+                        If InCom = ExpectedResponse Then
                             Setup.Append(InResp & vbCrLf)
                             OnProgress(New Dallaza.Communication.CommCommandProgressEventArgs(Setup, SetupLen))
                             OutWaiting = False
