@@ -28,12 +28,7 @@ Public Class CommCommandCheckOiml
 
 
     Protected Overrides Sub OnValidate(ByVal e As Dallaza.Communication.CommCommandValidateEventArgs)
-        Dim fromreadadd As Integer, toreadadd As Integer, towriteadd As Integer
-
-        fromreadadd = CInt("&H" & e.Match.Groups(1).Value)
-        toreadadd = CInt("&H" & e.Match.Groups(2).Value)
         m_WriteAddress = CInt("&H" & e.Match.Groups(3).Value)
-        towriteadd = CInt("&H" & e.Match.Groups(4).Value)
 
         ' A nonzero write start address marks the instrument as OIML.
         If (m_WriteAddress <> 0) Then m_IsOiml = True

@@ -120,8 +120,6 @@ Public Class CommCommandWriteSetup
 
                 Dim maxretry As Integer = 2
 
-                Ver = New CommCommandVer(mCommPort)
-
                 Do
                     Ver = New CommCommandVer(mCommPort)
                     Ver.Start(300)
