@@ -278,10 +278,10 @@ Public Class Dictionary
 			If IO.File.Exists(parentDir & "\" & l.LanguageName & ".ini") Then
 				LangUsable = true
 				' Each listed language opens its own dictionary file to read LANGUAGE_NAME.
-				Dim linid As New Dictionary(parentDir & "\" & l.LanguageName & ".ini", l.LanguageName)
-				Dim lcln As String = linid.GetText("LANGUAGE_NAME", "")
-				If lcln <> "" Then
-					LocalLang = lcln
+				Dim LanguageDictionary As New Dictionary(parentDir & "\" & l.LanguageName & ".ini", l.LanguageName)
+				Dim LocalName As String = LanguageDictionary.GetText("LANGUAGE_NAME", "")
+				If LocalName <> "" Then
+					LocalLang = LocalName
 				End If
 			End If
             l.LocalLanguageName = LocalLang
