@@ -82,7 +82,7 @@ Public Class Rs232
 
     <StructLayout(LayoutKind.Sequential, Pack:=1)>
     Private Structure DCB
-        Dim DCBLenght As Integer
+        Dim DCBlength As Integer
         Dim Baudrate As Integer
         Dim Bits1 As Integer
         Dim wReserved As Int16
@@ -96,15 +96,15 @@ Public Class Rs232
         Dim ErrorChar As Byte
         Dim EofChar As Byte
         Dim EvtChar As Byte
-        Dim wReserved32 As Int16
+        Dim wReserved1 As Int16
     End Structure
 
     <StructLayout(LayoutKind.Sequential, Pack:=1)>
     Private Structure COMMCONFIG
-        Dim dwSixze As Integer
+        Dim dwSize As Integer
         Dim wVersion As Int16
         Dim wReserved As Int16
-        Dim dcbx As DCB
+        Dim dcb As DCB
         Dim dwProviderSubType As Integer
         Dim dwProviderOffset As Integer
         Dim dwProviderSize As Integer
@@ -116,8 +116,8 @@ Public Class Rs232
         Dim ReadIntervalTimeout As Integer
         Dim ReadTotalTimeoutMultiplier As Integer
         Dim ReadTotalTimeoutConstant As Integer
-        Dim WriteIntervalMultiplier As Integer
-        Dim WriteTotalTimeoutCostant As Integer
+        Dim WriteTotalTimeoutMultiplier As Integer
+        Dim WriteTotalTimeoutConstant As Integer
     End Structure
 
     <StructLayout(LayoutKind.Sequential, Pack:=1)>
@@ -593,8 +593,8 @@ Public Class Rs232
                     ct.ReadIntervalTimeout = -1
                     ct.ReadTotalTimeoutMultiplier = 0
                     ct.ReadTotalTimeoutConstant = 0
-                    ct.WriteIntervalMultiplier = 0
-                    ct.WriteTotalTimeoutCostant = 0
+                    ct.WriteTotalTimeoutMultiplier = 0
+                    ct.WriteTotalTimeoutConstant = 0
 
                     Retval = SetCommTimeouts(mhRS, ct)
 
@@ -604,9 +604,6 @@ Public Class Rs232
                     ' evito che si verifichino interruzioni di trasmissioni in seguito ad errori
                     myDCB.Bits1 = myDCB.Bits1 And Not (ABORT_ON_ERROR_BIT)
 
-                    Dim parita As String = "NOEM"
-
-                    parita = meParity.ToString().Substring(7, 1)
                     ' Com-Status
                     Retval = BuildCommDCB(Me.Settings, myDCB)
                     ' Impostazioni della char device
@@ -640,7 +637,7 @@ Public Class Rs232
             ipRemoteEndPoint = New IPEndPoint(remoteAdd, mTCPPort)
             ipLocalEndPoint = New IPEndPoint(System.Net.IPAddress.Any, mTCPPort)
 
-            Dim succes As Boolean = True
+            Dim success As Boolean = True
             If mUDP Then
                 mSocket = New System.Net.Sockets.Socket(ipRemoteEndPoint.AddressFamily, SocketType.Dgram, ProtocolType.Udp)
             Else
@@ -656,19 +653,19 @@ Public Class Rs232
                 While Not mConnectionTerminated
                     Thread.Sleep(10)
                     If DateAndTime.Timer - t > 3 Then
-                        succes = False
+                        success = False
                         mSocket.Shutdown(SocketShutdown.Both)
                         mSocket.Close()
                         Exit While
                     End If
                 End While
             Catch ex As Exception
-                succes = False
+                success = False
             End Try
             ' In network mode mhRS holds no real handle. The value 1 is only a marker so that
             ' IsOpen and the mhRS checks elsewhere treat the socket as open. Blocking is
             ' restored so Send and Receive block instead of failing when the socket is busy.
-            If succes AndAlso mSocket.Connected Then
+            If success AndAlso mSocket.Connected Then
                 mhRS = 1
                 mSocket.Blocking = True
             Else
@@ -773,8 +770,8 @@ Public Class Rs232
         ct.ReadIntervalTimeout = 0
         ct.ReadTotalTimeoutMultiplier = 0
         ct.ReadTotalTimeoutConstant = miTimeout
-        ct.WriteIntervalMultiplier = 10
-        ct.WriteTotalTimeoutCostant = 100
+        ct.WriteTotalTimeoutMultiplier = 10
+        ct.WriteTotalTimeoutConstant = 100
         SetCommTimeouts(mhRS, ct)
 
 
