@@ -144,7 +144,7 @@ Public Class StxEtxProtocolTests
         Assert.False(p.DecodeMessage(frame, frame.Length, decoded, len))
         Assert.Equal(-5, len)
         Assert.False(p.DecodeMessage(New Byte() {&H2, &H3}, 2, decoded, len))
-        Assert.Equal(CUShort(&H31C3), CRC16.Calc(Text.Encoding.ASCII.GetBytes("123456789"), 9, 0))
+        Assert.Equal(CUShort(&H31C3), CRC16.Calculate(Text.Encoding.ASCII.GetBytes("123456789"), 9, &H1021US, 0))
     End Sub
 End Class
 

@@ -314,9 +314,4 @@ Public Class CRC16
         Next
         Return CUShort(crc)
     End Function
-
-    ''' <summary>Calculate with the CCITT polynomial &amp;H1021.</summary>
-    Public Shared Function Calc(ByVal data() As Byte, ByVal len As Integer, ByVal seed As UInt16) As UInt16
-        Return Calculate(data, len, &H1021US, seed)
-    End Function
 End Class

@@ -58,7 +58,6 @@ Public Class StxEtxProtocol
         Dim encoded(2 * msg.Length + 10) As Byte
         Dim len As Integer
         Dim crc As UInt16
-        Dim crc2 As UInt16
         Dim brc As Byte
 
         len = 1 ' Inizializzo così per tenere conto dello STX
@@ -66,8 +65,6 @@ Public Class StxEtxProtocol
 
         ' Calcolo il crc del messaggio
         crc = CRC16.Calculate(msg, msg.Length, _Polynomial, _Seed)
-
-        crc2 = CRC16.Calc(msg, msg.Length, _Seed)
 
         ' Il messaggio dovrà essere mascherato
 
