@@ -213,7 +213,7 @@ Public Class SerialPort
     Public Overrides Function Write(ByVal Command As CommCommand) As Boolean
 
         Dim write_done As Boolean
-        Dim delay As Long = 0
+        Dim tries As Long = 0
         Dim ret_ok As Boolean = False
         Dim ptr As Integer = 0
         Dim sent_bytes As Integer = 0
@@ -303,7 +303,7 @@ Public Class SerialPort
 
                             End If
 
-                            delay = 0
+                            tries = 0
 
                             ' The pause separates packets and is skipped after the last one.
                             If ptr < Command.Value.Length AndAlso port_pkt_interval > 0 Then
@@ -316,11 +316,11 @@ Public Class SerialPort
                         Else
                             ' A failed write restarts the whole command from the start; four
                             ' failures in a row end the loop.
-                            delay += 1
+                            tries += 1
                             ptr = 0
                         End If
 
-                        If delay > 3 Then Exit While
+                        If tries > 3 Then Exit While
 
                     Else
 
@@ -337,8 +337,8 @@ Public Class SerialPort
                     ' An exception retries the same fragment after 10 ms and counts toward the
                     ' failure limit.
                     Thread.Sleep(10)
-                    delay += 1
-                    If delay > 3 Then Exit While
+                    tries += 1
+                    If tries > 3 Then Exit While
 
                 End Try
 
@@ -354,7 +354,7 @@ Public Class SerialPort
     Public Overloads Function Write(ByVal bytes() As Byte) As Boolean
 
         Dim ret_ok As Boolean
-        Dim delay As Long = 0
+        Dim tries As Long = 0
         Dim ret As Boolean = False
 
         If Me.IsOpen = True Then
@@ -366,9 +366,9 @@ Public Class SerialPort
                     ' The loop ends after the first call that does not throw; only exceptions
                     ' cause a retry.
                     ret_ok = True
-                    delay += 1
+                    tries += 1
 
-                    If delay > 10 Then
+                    If tries > 10 Then
 
                         Exit While
                     End If
@@ -377,8 +377,8 @@ Public Class SerialPort
 
                     ' Retries continue every 10 ms while rs.Write throws, at most 10 times.
                     Thread.Sleep(10)
-                    delay += 1
-                    If delay > 10 Then Exit While
+                    tries += 1
+                    If tries > 10 Then Exit While
 
                 End Try
 
@@ -392,21 +392,21 @@ Public Class SerialPort
     Public Overloads Function Write(ByVal str As String) As Boolean
 
         Dim ret_ok As Boolean
-        Dim delay As Long = 0
+        Dim tries As Long = 0
         Dim ret As Boolean = False
         If Me.IsOpen() = True Then
             While ret_ok = False
                 Try
                     ret = rs.Write(str)
                     ret_ok = True
-                    delay += 1
-                    If delay > 10 Then
+                    tries += 1
+                    If tries > 10 Then
                         Exit While
                     End If
                 Catch ex As Exception
                     Thread.Sleep(10)
-                    delay += 1
-                    If delay > 10 Then Exit While
+                    tries += 1
+                    If tries > 10 Then Exit While
                 End Try
             End While
         End If
