@@ -282,7 +282,7 @@ Public Class FTP
     Public Function cmdPasv2Port() As Integer
 
         If mConnected Then
-            Dim a, b As Integer
+            Dim commaPos, endPos As Integer
             mBytes = Nothing
             Dim strTemp As String = "PASV" & vbCrLf
             RaiseEvent ServerCalled(strTemp)
@@ -300,15 +300,15 @@ Public Class FTP
                 ' The port comes from the last two numbers before ")". For "(192,168,1,5,19,137)"
                 ' that is 19 * 256 + 137 = 5001. The connection goes to mServerAddr, not to the
                 ' address in the reply.
-                a = strTemp.LastIndexOf(",")
-                b = strTemp.LastIndexOf(")")
-                cmdPasv2Port = CInt(strTemp.Substring(a + 1, b - a - 1))
+                commaPos = strTemp.LastIndexOf(",")
+                endPos = strTemp.LastIndexOf(")")
+                cmdPasv2Port = CInt(strTemp.Substring(commaPos + 1, endPos - commaPos - 1))
                 ' Substring(1, ...) shifts the text one character left, which is why the length
                 ' below subtracts 2 instead of 1.
-                strTemp = strTemp.Substring(1, a - 1)
-                b = a
-                a = strTemp.LastIndexOf(",")
-                cmdPasv2Port = CInt(256 * CInt(strTemp.Substring(a + 1, b - a - 2))) + cmdPasv2Port
+                strTemp = strTemp.Substring(1, commaPos - 1)
+                endPos = commaPos
+                commaPos = strTemp.LastIndexOf(",")
+                cmdPasv2Port = CInt(256 * CInt(strTemp.Substring(commaPos + 1, endPos - commaPos - 2))) + cmdPasv2Port
                 mTCPData = New System.Net.Sockets.TcpClient(mServerAddr.ToString, cmdPasv2Port)
 
                 ' Data reads are done in chunks of this size.
@@ -383,9 +383,9 @@ Public Class FTP
         If BytesWillRec >= 0 Then
             Try
                 ReDim mBytes(CInt(FileLen(strFN)))
-                Dim bb As IO.FileStream = File.OpenRead(strFN)
-                intBytesRec = bb.Read(mBytes, 0, FileLen(strFN))
-                bb.Close()
+                Dim source As IO.FileStream = File.OpenRead(strFN)
+                intBytesRec = source.Read(mBytes, 0, FileLen(strFN))
+                source.Close()
                 sendSize = 16384
                 Do While intSent < mBytes.Length
                     If (mBytes.Length - intSent) < 16384 Then
@@ -419,9 +419,9 @@ Public Class FTP
                 ' CInt throws OverflowException for files beyond the Integer range. That ends up
                 ' as UploadFailed.
                 ReDim mBytes(CInt(FileLen(strFN)))
-                Dim bb As IO.FileStream = File.OpenRead(strFN)
-                intBytesRec = bb.Read(mBytes, 0, FileLen(strFN))
-                bb.Close()
+                Dim source As IO.FileStream = File.OpenRead(strFN)
+                intBytesRec = source.Read(mBytes, 0, FileLen(strFN))
+                source.Close()
                 ' The array holds one byte more than the file, so Length - 1 writes exactly the
                 ' file's bytes.
                 ms.Write(mBytes, 0, mBytes.Length - 1)
@@ -474,7 +474,7 @@ Public Class FTP
                 Return ms
             End If
             Try
-                Dim aaa() As Byte
+                Dim fileBytes() As Byte
                 ' Binary type, so file bytes arrive without line-ending conversion.
                 FtpCommand("TYPE I")
                 Dim intDatPort As Integer = Me.cmdPasv2Port
@@ -490,11 +490,11 @@ Public Class FTP
 
                 ' intSize 0 reads until the server closes the data connection.
                 ms = OtherPortGet(intDatPort, intSize)
-                aaa = ms.ToArray
+                fileBytes = ms.ToArray
                 ' Create truncates a longer file that is already there.
-                Dim bb As IO.FileStream = File.Create(strDest)
-                bb.Write(aaa, 0, aaa.Length)
-                bb.Close()
+                Dim target As IO.FileStream = File.Create(strDest)
+                target.Write(fileBytes, 0, fileBytes.Length)
+                target.Close()
                 FtpGetFile = ms
                 ' On a fast link the 226 may already have come with the reply to RETR.
                 Dim temp As String = If(retrReply.Contains("226 "), retrReply.Substring(retrReply.IndexOf("226 ")), GetResponse())
