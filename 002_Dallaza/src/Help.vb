@@ -60,7 +60,6 @@ Public Class Help
 
         ' Set filename
         Dim filename As String = mFilesPath & "\" & argument & mLanguage & ".html"
-        Dim HelpFile As String = ""
 
         ' Find the file
         If IO.File.Exists(filename) Then

@@ -106,10 +106,10 @@ Public Class HexEncoding
         C = Char.ToUpper(C)
         Dim MinA As Integer = Asc("A")
         Dim Min0 As Integer = Asc("0")
-        Dim Ascw As Integer = Convert.ToInt32(C)
-        If Ascw >= MinA And Ascw < MinA + 6 Then
+        Dim CharCode As Integer = Convert.ToInt32(C)
+        If CharCode >= MinA And CharCode < MinA + 6 Then
             Return True
-        ElseIf Ascw >= Min0 And Ascw < Min0 + 10 Then
+        ElseIf CharCode >= Min0 And CharCode < Min0 + 10 Then
             Return True
         Else
             Return False

@@ -33,7 +33,7 @@ Public Class Product
     Private Shared mCountry As String
     Private Shared mPhone As String
     Private Shared mFax As String
-    Private Shared mNetUPdate As Boolean
+    Private Shared mNetUpdate As Boolean
     Private Shared mLoaded As Boolean = False
     Private Shared mIsCustom As Boolean = False
 
@@ -197,7 +197,7 @@ Public Class Product
 
     Public Shared ReadOnly Property NetUpdate() As Boolean
         Get
-            Return mNetUPdate
+            Return mNetUpdate
         End Get
     End Property
 
@@ -219,7 +219,7 @@ Public Class Product
         mEmail = dict.GetText("Email", "")
         mWWW = dict.GetText("Www", "")
         mWCName = dict.GetText("WCName", "")
-        mNetUPdate = dict.GetText("NetUpdate", "0") = "1"
+        mNetUpdate = dict.GetText("NetUpdate", "0") = "1"
         mIsCustom = dict.GetText("IsCustom", "0") = "1"
         mProductIcon = CType(LoadImageFile(dict, "ProductIcon", True), Icon)
         mCustIcon = CType(LoadImageFile(dict, "CustIcon", True), Icon)
