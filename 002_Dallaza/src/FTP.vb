@@ -148,7 +148,7 @@ Public Class FTP
             mBytes = System.Text.Encoding.ASCII.GetBytes("QUIT" & vbCrLf)
 
             mNetStream.Write(mBytes, 0, mBytes.Length)
-            Dim Response As String = Me.GetResponse 'Server default with the exit result... not necessary to show anymore
+            Me.GetResponse() 'Server default with the exit result... not necessary to show anymore
             mTCPClient.Close()
 
         Catch exc As Exception
@@ -233,7 +233,7 @@ Public Class FTP
     Public Function DirList(Optional ByVal cDirectory As String = "..") As String
 
         Dim strTemp As String
-        Dim intSendTo As Integer
+        Dim intDataPort As Integer
         Dim ms As MemoryStream = New MemoryStream()
 
         If mConnected Then
@@ -243,7 +243,7 @@ Public Class FTP
             End If
             Try
                 'Tell the server one other port to send the list
-                intSendTo = cmdPasv2Port() 'Ret: what port it will sent
+                intDataPort = cmdPasv2Port() 'Ret: what port it will sent
                 ' The default ".." sends "LIST -aL" with no path rather than listing "..".
                 If cDirectory = ".." Then
                     strTemp = "LIST -aL" & vbCrLf
@@ -263,7 +263,7 @@ Public Class FTP
                     Return ""
                 End If
 
-                ms = GetInfo(intSendTo)
+                ms = GetInfo(intDataPort)
                 DirList = System.Text.Encoding.ASCII.GetString(ms.ToArray, 0, ms.Length)
                 ' The one read after the data is the 226, unless it already came with the reply
                 ' to LIST.
@@ -550,7 +550,7 @@ Public Class FTP
     ''' </summary>
     Public Function FileDet(ByVal strFN As String) As String
         Dim strTemp As String
-        Dim intSendTo As Integer
+        Dim intDataPort As Integer
         Dim ms As MemoryStream = New MemoryStream()
 
         If mConnected Then
@@ -560,7 +560,7 @@ Public Class FTP
             End If
             Try
                 'Tell the server one other port to send the list
-                intSendTo = cmdPasv2Port() 'Ret: what port it will sent
+                intDataPort = cmdPasv2Port() 'Ret: what port it will sent
 
                 strTemp = "LIST " & strFN & vbCrLf 'Send the list command to change cFileName: ByVal
                 RaiseEvent ServerCalled(strTemp)
@@ -577,7 +577,7 @@ Public Class FTP
                     Return ""
                 End If
 
-                ms = GetInfo(intSendTo)
+                ms = GetInfo(intDataPort)
 
                 FileDet = System.Text.Encoding.ASCII.GetString(ms.ToArray, 0, ms.Length)
                 If Not strTemp.Contains("226 ") Then GetResponse() '(-) One more wait
