@@ -1,8 +1,4 @@
-#If CONFIG = "VersionCLT_10_ENG" Then
 Imports Dallaza.Dictionary
-#Else
-Imports Dallaza.Languages
-#End If
 
 Imports Dallaza.Communication
 

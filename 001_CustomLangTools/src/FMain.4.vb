@@ -1,4 +1,4 @@
-Imports IniDictionary
+Imports Dallaza.Dictionary
 Imports Dallaza
 Imports Dallaza.Communication
 Imports Dallaza.Instruments

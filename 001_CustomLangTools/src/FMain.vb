@@ -1,4 +1,4 @@
-Imports Dallaza.Communication.Protocol
+Imports Dallaza.Communication
 Imports Dallaza.Dictionary
 Imports Dallaza.Instruments
 Imports System.IO
