@@ -155,28 +155,28 @@ Partial Public Class FMain
         Select Case mConfig.Language
             Case "English"
 
-                Img = ImageListFlags.Images.Item(1)
+                Img = ImageListFlags.Images.Item(FLAG.ENGLAND)
 
             Case "Italiano"
 
-                Img = ImageListFlags.Images.Item(0)
+                Img = ImageListFlags.Images.Item(FLAG.ITALY)
 
             Case "Deutsch"
 
-                Img = ImageListFlags.Images.Item(3)
+                Img = ImageListFlags.Images.Item(FLAG.GERMANY)
 
             Case "Español"
 
-                Img = ImageListFlags.Images.Item(4)
+                Img = ImageListFlags.Images.Item(FLAG.SPAIN)
 
             Case "Français"
 
-                Img = ImageListFlags.Images.Item(2)
+                Img = ImageListFlags.Images.Item(FLAG.FRANCE)
 
             ' Any unlisted language shows the English flag.
             Case Else
 
-                Img = ImageListFlags.Images.Item(1)
+                Img = ImageListFlags.Images.Item(FLAG.ENGLAND)
 
         End Select
 
@@ -446,8 +446,8 @@ Partial Public Class FMain
                 GetCodepages()
                 GetCustomLanguage()
 
-                ReadTexts(1)
-                ReadTexts(3)
+                ReadTexts(MODELANG.ENGLISH)
+                ReadTexts(MODELANG.CUSTOM)
 
                 TextsOk = mComEnabled
                 If mComEnabled Then

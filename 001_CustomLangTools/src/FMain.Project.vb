@@ -45,9 +45,9 @@ Partial Public Class FMain
             ' and 2 is an error. A text is an error when it fails CheckString or is longer than
             ' its source text.
             If CheckString(text, ListBox1.Items(ListBox1.SelectedIndex).ToString) = "" AndAlso text.Length <= ListBox1.Items(ListBox1.SelectedIndex).ToString().Length Then
-                TextError(ListBox2.SelectedIndex) = 0
+                TextError(ListBox2.SelectedIndex) = TEXTSTAT.OK
             Else
-                TextError(ListBox2.SelectedIndex) = 2
+                TextError(ListBox2.SelectedIndex) = TEXTSTAT.ERR
             End If
 
             txtCustomLangText.Text = text
@@ -335,9 +335,9 @@ Partial Public Class FMain
                     ListBox1.Items.Add(StrArray(0))
                     ListBox2.Items.Add(StrArray(1))
                     If RTrim(StrArray(1)) = "" AndAlso RTrim(StrArray(0)) <> "" Then
-                        TextError(Start) = 1
+                        TextError(Start) = TEXTSTAT.WRN
                     Else
-                        TextError(Start) = 0
+                        TextError(Start) = TEXTSTAT.OK
                     End If
                 Next
 
@@ -398,7 +398,7 @@ Partial Public Class FMain
             ' The translation becomes identical to the source, so the length rule holds. All flags
             ' are reset without running CheckString.
             For l = 0 To ListBox1.Items.Count - 1
-                TextError(l) = 0
+                TextError(l) = TEXTSTAT.OK
                 ListBox2.Items.Add(ListBox1.Items(l))
             Next
 
@@ -418,9 +418,9 @@ Partial Public Class FMain
     Private Sub btnVerify_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnVerify.Click
         Dim verStr As String = StringVersion
 
-        If CheckTexts(2) Then
+        If CheckTexts(TEXTSTAT.ERR) Then
 
-            If Not CheckTexts(1) Then
+            If Not CheckTexts(TEXTSTAT.WRN) Then
                 If MessageBox.Show(mDictionary.GetText("TXT_CHECK_VERSION_TEXTS_WARNING", DTXT_CHECK_VERSION_TEXTS_WARNING), Application.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.No Then
                     Exit Sub
                 End If
@@ -460,7 +460,7 @@ Partial Public Class FMain
 
                         GetNumTexts()
                         ResetTextError()
-                        ReadTexts(2)
+                        ReadTexts(MODELANG.COMBO)
 
                         TextsOk = mComEnabled
                         If Not mComEnabled Then
@@ -474,7 +474,7 @@ Partial Public Class FMain
 
                                 StrNew = ""
 
-                                TextError(i) = 1
+                                TextError(i) = TEXTSTAT.WRN
 
                                 For c = 0 To strText1.Count - 1
 
@@ -488,7 +488,7 @@ Partial Public Class FMain
                                         If RTrim(StrNew) = "" AndAlso RTrim(ListBox1.Items(i)) <> "" Then
                                             Exit For
                                         Else
-                                            TextError(i) = 0
+                                            TextError(i) = TEXTSTAT.OK
                                         End If
 
                                         Exit For
@@ -536,11 +536,11 @@ Partial Public Class FMain
         e.DrawBackground()
         Dim FontColor As Brush
 
-        If TextError(e.Index) > 0 Then
+        If TextError(e.Index) > TEXTSTAT.OK Then
             ' A background other than white is taken as the selected row. There the error colour
             ' goes to the text, because filling the row would hide the selection highlight.
             If e.BackColor.ToArgb() <> Color.White.ToArgb Then
-                If TextError(e.Index) = 2 Then
+                If TextError(e.Index) = TEXTSTAT.ERR Then
                     FontColor = Brushes.Yellow
                 Else
                     FontColor = Brushes.Orange
@@ -548,7 +548,7 @@ Partial Public Class FMain
             Else
                 FontColor = Brushes.Black
 
-                If TextError(e.Index) = 2 Then
+                If TextError(e.Index) = TEXTSTAT.ERR Then
                     e.Graphics.FillRectangle(Brushes.Yellow, e.Bounds)
                 Else
                     e.Graphics.FillRectangle(Brushes.Orange, e.Bounds)
@@ -572,9 +572,9 @@ Partial Public Class FMain
         e.DrawBackground()
         Dim FontColor As Brush
 
-        If TextError(e.Index) > 0 Then
+        If TextError(e.Index) > TEXTSTAT.OK Then
             If e.BackColor.ToArgb() <> Color.White.ToArgb Then
-                If TextError(e.Index) = 2 Then
+                If TextError(e.Index) = TEXTSTAT.ERR Then
                     FontColor = Brushes.Yellow
                 Else
                     FontColor = Brushes.Orange
@@ -582,7 +582,7 @@ Partial Public Class FMain
             Else
                 FontColor = Brushes.Black
 
-                If TextError(e.Index) = 2 Then
+                If TextError(e.Index) = TEXTSTAT.ERR Then
                     e.Graphics.FillRectangle(Brushes.Yellow, e.Bounds)
                 Else
                     e.Graphics.FillRectangle(Brushes.Orange, e.Bounds)
@@ -692,7 +692,7 @@ Partial Public Class FMain
 
                     ' Starts as a warning and is cleared only by a matching line that passes the
                     ' checks.
-                    TextError(i) = 1
+                    TextError(i) = TEXTSTAT.WRN
 
                     cnt = 0
                     While cnt < fLines
@@ -720,10 +720,10 @@ Partial Public Class FMain
                                         If RTrim(lineArray(2)) = "" AndAlso RTrim(ListBox1.Items(i)) <> "" Then
                                             Exit While
                                         Else
-                                            TextError(i) = 0
+                                            TextError(i) = TEXTSTAT.OK
                                         End If
                                     Else
-                                        TextError(i) = 2
+                                        TextError(i) = TEXTSTAT.ERR
                                     End If
                                     Exit While
                                 End If
@@ -760,8 +760,8 @@ Partial Public Class FMain
     Private Function CheckTexts(ByVal value As Integer) As Boolean
         Dim i As Integer
         For i = 0 To NumTexts - 1
-            If value = 0 Then
-                If TextError(i) > 0 Then
+            If value = TEXTSTAT.OK Then
+                If TextError(i) > TEXTSTAT.OK Then
                     Return False
                 End If
             Else
@@ -780,8 +780,8 @@ Partial Public Class FMain
         Dim i As Integer
 
         For i = 0 To NumTexts - 1
-            If TextError(i) > 0 Then
-                If TextError(i) = 2 Then
+            If TextError(i) > TEXTSTAT.OK Then
+                If TextError(i) = TEXTSTAT.ERR Then
                     errors += 1
                 Else
                     warnings += 1
@@ -821,8 +821,8 @@ Partial Public Class FMain
         Dim str2 As String
 
         For i = 0 To NumTexts - 1
-            If TextError(i) > 0 Then
-                If TextError(i) = 2 Then
+            If TextError(i) > TEXTSTAT.OK Then
+                If TextError(i) = TEXTSTAT.ERR Then
                     errors += 1
                 Else
                     warnings += 1

@@ -15,20 +15,20 @@ Partial Public Class FMain
         While trycnt > 0
             Dim langIndex As Integer
             Select Case value
-                Case 1
+                Case MODELANG.ENGLISH
                     langIndex = DefaultLang
-                Case 2
+                Case MODELANG.COMBO
                     langIndex = cmbLanguages.SelectedIndex
-                Case 3
-                    ' Index 3 selects the slot one past the last entry of cmbLanguages. With 5
+                Case MODELANG.CUSTOM
+                    ' CUSTOM selects the slot one past the last entry of cmbLanguages. With 5
                     ' built-in languages (indexes 0 to 4), index 5 is the custom language.
                     langIndex = cmbLanguages.Items.Count
-                Case 0
+                Case MODELANG.RESET
                     langIndex = DefaultLang
                 Case Else
                     langIndex = DefaultLang
             End Select
-            If value = 0 Then
+            If value = MODELANG.RESET Then
                 Dim cmd As New CommCommandResetLang(m_SC)
 
                 '<= Send command to G250 (RS232 or Modem) step 1
@@ -71,7 +71,7 @@ Partial Public Class FMain
                     ' the last built-in language. ReadTexts takes that as "nothing to read" and
                     ' fills the custom list with empty entries. Every other outcome, success
                     ' included, returns False.
-                    If cmd.LastException.Number = 3 AndAlso value = 3 Then Return True
+                    If cmd.LastException.Number = 3 AndAlso value = MODELANG.CUSTOM Then Return True
                     trycnt -= 1
                     If trycnt = 0 Then
                         mComEnabled = False
@@ -95,13 +95,13 @@ Partial Public Class FMain
         lblWarningText.Visible = False
     End Sub
     Private Sub ReadTexts(ByVal value As Integer)
-        Dim sw As Boolean = SetLanguage(value)
+        Dim CustomSlotEmpty As Boolean = SetLanguage(value)
         If Not mComEnabled Then Exit Sub
 
         Dim index As Integer = 0
         Dim rdCodePage As Integer = 1252
         ToolStripProgressBar1.Value = 0
-        If value = 3 Then
+        If value = MODELANG.CUSTOM Then
             StatusBar2.Text = mDictionary.GetText("TXT_CUSTOMLANG_TEXTS_RECEIVING", DTXT_CUSTOMLANG_TEXTS_RECEIVING)
             ListBox2.Items.Clear()
             ' The codepage is the first four characters of the combo item, which GetCodepages
@@ -119,12 +119,12 @@ Partial Public Class FMain
             ' The custom slot gave nothing to read. Each text becomes an empty entry, flagged 1
             ' (untranslated) wherever the source text is not blank. ListBox1 must already hold
             ' NumTexts source texts here.
-            If sw Then
+            If CustomSlotEmpty Then
                 ListBox2.Items.Add("")
                 If RTrim(ListBox1.Items.Item(index)) <> "" Then
-                    TextError(index) = 1
+                    TextError(index) = TEXTSTAT.WRN
                 Else
-                    TextError(index) = 0
+                    TextError(index) = TEXTSTAT.OK
                 End If
             Else
                 '<= Send command to G250 (RS232 or Modem) step 1
@@ -143,12 +143,12 @@ Partial Public Class FMain
                 End While
                 If cmd.LastException.Number = 0 Then
                     Dim txt As String = CText.CodePageToUnicode(cmd.Text, rdCodePage)
-                    If value = 3 Then
+                    If value = MODELANG.CUSTOM Then
                         ListBox2.Items.Add(txt)
                         If RTrim(txt) = "" AndAlso RTrim(ListBox1.Items.Item(index)) <> "" Then
-                            TextError(index) = 1
+                            TextError(index) = TEXTSTAT.WRN
                         Else
-                            TextError(index) = 0
+                            TextError(index) = TEXTSTAT.OK
                         End If
                     Else
                         ListBox1.Items.Add(txt)
@@ -170,7 +170,7 @@ Partial Public Class FMain
         ToolStripProgressBar1.Value = 0
         StatusBar2.Text = ""
         ' Resets the device language after every read. It does nothing once mComEnabled is False.
-        SetLanguage(0)
+        SetLanguage(MODELANG.RESET)
     End Sub
     Private Sub GetCodepages()
         If Not mComEnabled Then Exit Sub
@@ -278,7 +278,7 @@ Partial Public Class FMain
         Else
             ' A False from CheckTexts only asks for confirmation. Refusing it, or refusing the
             ' normal send prompt, skips the per-text check and returns False.
-            If Not CheckTexts(0) Then
+            If Not CheckTexts(TEXTSTAT.OK) Then
                 If send Then
                     If MessageBox.Show(mDictionary.GetText("TXT_CUSTOMLANG_WARNING", DTXT_CUSTOMLANG_WARNING), Application.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.No Then
                         merr = False
@@ -298,7 +298,7 @@ Partial Public Class FMain
                     ' error is still marked.
                     If ListBox2.Items(n).ToString.Length > ListBox1.Items(n).ToString.Length Or _
                         CheckString(ListBox2.Items(n).ToString, ListBox1.Items(n).ToString) <> "" Then
-                        TextError(n) = 2
+                        TextError(n) = TEXTSTAT.ERR
                         If merr Then
                             merr = False
                             If send Then
@@ -399,7 +399,7 @@ Partial Public Class FMain
         If ComOpen() Then
             DisableGroupBox()
             ListBox2.SelectedIndex = -1
-            ReadTexts(2)
+            ReadTexts(MODELANG.COMBO)
             TextsOk = mComEnabled
             ' After a failure the source list is cleared and the custom-text controls are
             ' disabled, because the custom texts are checked against these entries by index.
@@ -424,8 +424,8 @@ Partial Public Class FMain
     ''' </summary>
     Private Sub TextErrorVis(ByVal index As Integer)
         Dim visible As Boolean = False
-        If index >= 0 AndAlso TextError(index) > 0 Then
-            If TextError(index) = 1 Then
+        If index >= 0 AndAlso TextError(index) > TEXTSTAT.OK Then
+            If TextError(index) = TEXTSTAT.WRN Then
                 lblWarningText.Text = mDictionary.GetText("TXT_WARNING_TRANSL", DTXT_WARNING_TRANSL)
                 lblWarningImg.Image = ImageList3.Images(1)
             Else
@@ -504,7 +504,7 @@ Partial Public Class FMain
             DisableGroupBox()
             ListBox1.SelectedIndex = -1
             GetCustomLanguage()
-            ReadTexts(3)
+            ReadTexts(MODELANG.CUSTOM)
             TextsOk = mComEnabled
             If Not mComEnabled Then
                 MessageBox.Show(mDictionary.GetText("TXT_COMMUNICATION_ERR", DTXT_COMMUNICATION_ERR), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -629,9 +629,9 @@ Partial Public Class FMain
             Dim merr As String = CheckString(txtCustomLangText.Text, ListBox1.Items.Item(ListBox1.SelectedIndex).ToString)
             If merr = "" Then
                 ' The flag is cleared only when the committed text fits within the source length.
-                If TextError(ListBox2.SelectedIndex) > 0 AndAlso _
+                If TextError(ListBox2.SelectedIndex) > TEXTSTAT.OK AndAlso _
                     txtCustomLangText.Text.Length <= ListBox1.Items.Item(ListBox1.SelectedIndex).ToString.Length Then
-                    TextError(ListBox2.SelectedIndex) = 0
+                    TextError(ListBox2.SelectedIndex) = TEXTSTAT.OK
                 End If
                 ListBox2.Items(ListBox2.SelectedIndex) = txtCustomLangText.Text
                 ListBox1.TopIndex = ListBox2.TopIndex
