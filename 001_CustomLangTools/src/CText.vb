@@ -155,7 +155,7 @@ Public Class CText
 
 
         Dim strRet As String
-        Dim biteCodePage() As Byte
+        Dim byteCodePage() As Byte
         Dim ce As Text.Encoding
         Dim iIndex As Integer
 
@@ -176,12 +176,12 @@ Public Class CText
 
             'encode the unicode string to the output object.
 
-            biteCodePage = System.Text.Encoding.Convert(uc, ce, unicodeBytes)
+            byteCodePage = System.Text.Encoding.Convert(uc, ce, unicodeBytes)
 
             strRet = ""
 
-            For iIndex = 0 To biteCodePage.Length - 1
-                strRet &= ChrW(biteCodePage(iIndex))
+            For iIndex = 0 To byteCodePage.Length - 1
+                strRet &= ChrW(byteCodePage(iIndex))
             Next
         End If
 
@@ -195,8 +195,8 @@ Public Class CText
     Public Shared Function CodePageToUnicode(ByVal text As String, ByVal codepage As Integer) As String
 
         Dim strRet As String
-        Dim biteUnicode() As Byte
-        Dim biteCodePage() As Byte
+        Dim byteUnicode() As Byte
+        Dim byteCodePage() As Byte
         Dim ce As Text.Encoding
         Dim uc As Text.UnicodeEncoding
         Dim iIndex As Integer
@@ -212,18 +212,18 @@ Public Class CText
 
             uc = New Text.UnicodeEncoding
 
-            ReDim biteCodePage(text.Length - 1)
+            ReDim byteCodePage(text.Length - 1)
 
-            For iIndex = 0 To biteCodePage.Length - 1
+            For iIndex = 0 To byteCodePage.Length - 1
                 currByte = CByte(AscW(text.Substring(iIndex, 1)))
-                biteCodePage(iIndex) = currByte
+                byteCodePage(iIndex) = currByte
             Next
 
             'convert the code page input string
 
-            biteUnicode = System.Text.Encoding.Convert(ce, uc, biteCodePage)
+            byteUnicode = System.Text.Encoding.Convert(ce, uc, byteCodePage)
 
-            strRet = uc.GetString(biteUnicode)
+            strRet = uc.GetString(byteUnicode)
 
         End If
 

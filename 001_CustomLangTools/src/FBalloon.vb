@@ -13,13 +13,13 @@ Public Class FBalloon
         mMessage = msg
         mOkText = ok_text
         mLocX = xloc
-        mlocY = yloc
+        mLocY = yloc
     End Sub
 
     Private mMessage As String
     Private mOkText As String
     Private mLocX As Integer
-    Private mlocY As Integer
+    Private mLocY As Integer
     Const ARCSIZE As Integer = 20
     Const ARROW_RIGHT As Integer = 5
     Const ARROW_WIDTH As Integer = 10
@@ -113,7 +113,7 @@ Public Class FBalloon
         Dim height As Integer = btnOk.Location.Y + btnOk.Height + ARCSIZE + ARROW_LENGTH
         ' On this borderless form the arrow tip sits at client Y = height, so the tip lands on
         ' yloc. The form's right edge lands ARROW_RIGHT to the right of xloc.
-        Dim posFreccia As Point = New Point(mLocX + ARROW_RIGHT - Me.Width, mlocY - height)
+        Dim posFreccia As Point = New Point(mLocX + ARROW_RIGHT - Me.Width, mLocY - height)
 
 
         Me.Location = posFreccia

@@ -23,16 +23,15 @@ Public Class FLanguage
         'find available *.ini files
         Dim files As String() = Directory.GetFiles(Path.Combine(Application.StartupPath, "Language"), "*.ini")
         Dim fname As String
-        Dim fshort As String
+        Dim fpath As String
         Dim split As String()
-        Dim langindex As Boolean = False
-        Dim cts As String
+        Dim langfound As Boolean = False
         Dim cnt As Integer = 0
 
         'go through the ini files
-        For Each fshort In files
+        For Each fpath In files
             'shorten fname ( ~/dir.../name.ext >> name.ext >> name )
-            fname = fshort
+            fname = fpath
             split = fname.Split(Path.DirectorySeparatorChar)
             fname = split(split.Length - 1)
             ' InStr is 1-based, so for "German.ini" it returns 7 and Substring(0, 6) yields
@@ -48,7 +47,7 @@ Public Class FLanguage
                 ' Case-sensitive match, unlike the LANGUAGES check above; only an exact match is
                 ' preselected.
                 If fname = mDictionary.Language Then
-                    langindex = True
+                    langfound = True
                 End If
                 cnt += 1
             End If
@@ -57,7 +56,7 @@ Public Class FLanguage
         If cnt = 0 Then
             cmbLanguageConf.Items.Add("English")
         End If
-        If langindex Then
+        If langfound Then
             ' On a DropDownList, setting Text selects the matching item.
             cmbLanguageConf.Text = mDictionary.Language
         Else

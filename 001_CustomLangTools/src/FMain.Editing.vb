@@ -35,12 +35,12 @@ Partial Public Class FMain
 	Private Class IndexList
 		Implements IComparable
 
-		Public lenght As Integer
+		Public length As Integer
 		Public index As Integer
 
 		Sub New(ByVal len As Integer, ByVal i As Integer)
 			MyBase.New()
-			lenght = len
+			length = len
 			index = i
 		End Sub
 
@@ -48,11 +48,11 @@ Partial Public Class FMain
 		''' Orders by length only; equal lengths compare as equal whatever their index.
 		''' </summary>
 		Public Function CompareTo(ByVal obj As [Object]) As Integer Implements IComparable.CompareTo
-			Dim a As IndexList
-			a = CType(obj, IndexList)
-			If (lenght > a.lenght) Then
+			Dim other As IndexList
+			other = CType(obj, IndexList)
+			If (length > other.length) Then
 				Return 1
-			ElseIf (lenght < a.lenght) Then
+			ElseIf (length < other.length) Then
 				Return -1
 			End If
 

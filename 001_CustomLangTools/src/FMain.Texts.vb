@@ -190,10 +190,10 @@ Partial Public Class FMain
         If cmd.LastException.Number = 0 Then
             ' The reply is a comma-separated list of codepage numbers. The item text starts with
             ' the number because the codepage is parsed back from its first four characters.
-            Dim aCodepages() As String = CStr(cmd.CodePages).Split(CChar(","))
+            Dim aCodepages() As String = cmd.CodePages.Split(","c)
             For index = 0 To aCodepages.Length - 1
                 Dim item As String = aCodepages(index) & _
-                    " (" & CodePageStruct.Text(Val(aCodepages(index).ToString)) & ")"
+                    " (" & CodePageStruct.Text(Val(aCodepages(index))) & ")"
                 cmbCodepages.Items.Add(item)
             Next
         Else
@@ -218,7 +218,7 @@ Partial Public Class FMain
         If cmd.LastException.Number = 0 Then
             ' The reply is comma-separated: label, description, codepage. It needs at least three
             ' fields, or the indexing below throws.
-            Dim aGetCustomLanguage() As String = CStr(cmd.GetCustomLang).Split(CChar(","))
+            Dim aGetCustomLanguage() As String = cmd.GetCustomLang.Split(","c)
             txtCustomLangLbl.Text = RTrim(aGetCustomLanguage(0))
             txtCustomLangDescr.Text = RTrim(aGetCustomLanguage(1))
 
@@ -271,27 +271,27 @@ Partial Public Class FMain
     ''' asked, and a different error text is shown.
     ''' </summary>
     Private Function CheckCustomLanguage(Optional ByVal send As Boolean = True) As Boolean
-        Dim merr As Boolean = True
+        Dim isValid As Boolean = True
         If txtCustomLangLbl.Text.Trim = "" Or txtCustomLangDescr.Text.Trim = "" Then
             MessageBox.Show(mDictionary.GetText("TXT_CUSTOMLANG_DESCR_ERROR", DTXT_CUSTOMLANG_DESCR_ERROR), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Stop)
-            merr = False
+            isValid = False
         Else
             ' A False from CheckTexts only asks for confirmation. Refusing it, or refusing the
             ' normal send prompt, skips the per-text check and returns False.
             If Not CheckTexts(TEXTSTAT.OK) Then
                 If send Then
                     If MessageBox.Show(mDictionary.GetText("TXT_CUSTOMLANG_WARNING", DTXT_CUSTOMLANG_WARNING), Application.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = Windows.Forms.DialogResult.No Then
-                        merr = False
+                        isValid = False
                     End If
                 End If
             Else
                 If send Then
                     If MessageBox.Show(mDictionary.GetText("TXT_CUSTOMLANG_ASK_SEND", DTXT_CUSTOMLANG_ASK_SEND), Application.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.No Then
-                        merr = False
+                        isValid = False
                     End If
                 End If
             End If
-            If merr Then
+            If isValid Then
                 For n = 0 To NumTexts - 1
                     ' Error 2 marks a text longer than its source or with mismatched placeholders.
                     ' It replaces any warning 1. Only the first error shows a message, and every
@@ -299,8 +299,8 @@ Partial Public Class FMain
                     If ListBox2.Items(n).ToString.Length > ListBox1.Items(n).ToString.Length Or _
                         CheckString(ListBox2.Items(n).ToString, ListBox1.Items(n).ToString) <> "" Then
                         TextError(n) = TEXTSTAT.ERR
-                        If merr Then
-                            merr = False
+                        If isValid Then
+                            isValid = False
                             If send Then
                                 MessageBox.Show(mDictionary.GetText("TXT_CUSTOMLANG_TEXTS_ERROR", DTXT_CUSTOMLANG_TEXTS_ERROR), Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Stop)
                             Else
@@ -312,7 +312,7 @@ Partial Public Class FMain
                 SetErrorsGroupBox()
             End If
         End If
-        Return merr
+        Return isValid
     End Function
     Private Sub SetCustomLangSend(ByVal init As Boolean)
         If Not mComEnabled Then Exit Sub
@@ -564,7 +564,7 @@ Partial Public Class FMain
                     inStr = True
                 End If
             Else
-                Dim cm As Object = strData(index)
+                Dim cm As Char = strData(index)
                 If Not strarray Is Nothing Then
                     If cindex < strarray.Length Then
                         strarray(cindex) &= cm
