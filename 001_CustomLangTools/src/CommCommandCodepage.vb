@@ -20,9 +20,7 @@ Public Class CommCommandCodepage
     End Sub
 
     Protected Overrides Sub OnValidate(ByVal e As Dallaza.Communication.CommCommandValidateEventArgs)
-        Dim sCodepages As String
-        sCodepages = e.Match.Groups("codepages").Value
-        m_StringCodePages = sCodepages
+        m_StringCodePages = e.Match.Groups("codepages").Value
     End Sub
 
     Public ReadOnly Property CodePages() As String
@@ -76,9 +74,7 @@ Public Class CommCommandGetCustomLang
     End Sub
 
     Protected Overrides Sub OnValidate(ByVal e As Dallaza.Communication.CommCommandValidateEventArgs)
-        Dim sCustomLang As String
-        sCustomLang = e.Match.Groups("customlang").Value
-        m_StringCustomLang = sCustomLang
+        m_StringCustomLang = e.Match.Groups("customlang").Value
     End Sub
 
     Public ReadOnly Property GetCustomLang() As String
@@ -136,13 +132,9 @@ Public Class CommCommandGetLang
     End Sub
 
     Protected Overrides Sub OnValidate(ByVal e As Dallaza.Communication.CommCommandValidateEventArgs)
-        Dim nText As Integer
-        Dim sLanguages As String
         ' Val drops the leading zeros, so "0350" becomes 350.
-        nText = Val(e.Match.Groups("texts").Value)
-        m_NumTexts = nText
-        sLanguages = e.Match.Groups("languages").Value
-        m_StringLanguages = sLanguages
+        m_NumTexts = Val(e.Match.Groups("texts").Value)
+        m_StringLanguages = e.Match.Groups("languages").Value
     End Sub
 
     Public ReadOnly Property NumTexts() As Integer
@@ -231,9 +223,7 @@ Public Class CommCommandNumTextSections
     End Sub
 
     Protected Overrides Sub OnValidate(ByVal e As Dallaza.Communication.CommCommandValidateEventArgs)
-        Dim nSections As Integer
-        nSections = Val(e.Match.Groups("sections").Value)
-        m_NumSections = nSections
+        m_NumSections = Val(e.Match.Groups("sections").Value)
     End Sub
 
     Public ReadOnly Property NumSections() As Integer
@@ -262,9 +252,7 @@ Public Class CommCommandTextSection
     End Sub
 
     Protected Overrides Sub OnValidate(ByVal e As Dallaza.Communication.CommCommandValidateEventArgs)
-        Dim sSection As String
-        sSection = e.Match.Groups("section").Value
-        m_StringSection = sSection
+        m_StringSection = e.Match.Groups("section").Value
     End Sub
 
     Public ReadOnly Property Section() As String
