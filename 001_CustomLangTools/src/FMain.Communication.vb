@@ -221,9 +221,9 @@ Partial Public Class FMain
 
                     VersionNumeric = m_ver.Firmware_Name
 
-                    If m_ver.Firmware_Name.Length < 8 Then
+                    If m_ver.Firmware_Name.Length < FirmwareNameLen Then
 
-                        VersionNumeric = VersionNumeric & New String(" "c, 8 - m_ver.Firmware_Name.Length)
+                        VersionNumeric = VersionNumeric & New String(" "c, FirmwareNameLen - m_ver.Firmware_Name.Length)
 
                     End If
 
@@ -385,9 +385,9 @@ Partial Public Class FMain
         ' Expects the layout built in ComOpen: the first 8 characters are the padded name, and the
         ' rest are three two-character parts. "ABC     010203" becomes "ABC Ver:01.02.03". Only
         ' called when StringVersion is not empty.
-        TempName = StringVersion.Remove(8, StringVersion.Length - 8).Trim
+        TempName = StringVersion.Remove(FirmwareNameLen, StringVersion.Length - FirmwareNameLen).Trim
 
-        TempName = TempName & " Ver:" & StringVersion.Substring(8).Insert(2, ".").Insert(5, ".")
+        TempName = TempName & " Ver:" & StringVersion.Substring(FirmwareNameLen).Insert(2, ".").Insert(5, ".")
 
         StatusBar1.Text = TempName
 

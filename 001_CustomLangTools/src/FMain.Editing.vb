@@ -557,7 +557,7 @@ Partial Public Class FMain
 		' The code page is read from the first four characters of the selected item, for example
 		' "1252 ..." gives 1252. Val returns 0 for a non-numeric prefix. An item shorter than four
 		' characters, or no selection, throws.
-		codepage = Val(cmbCodepages.Items.Item(cmbCodepages.SelectedIndex).ToString.Substring(0, 4))
+		codepage = Val(cmbCodepages.Items.Item(cmbCodepages.SelectedIndex).ToString.Substring(0, CodepageLen))
 		dlg = New FResource(cmbSections.Items, ListBox1.Items, ListBox2.Items, SectionStartText, codepage, txtCustomLangLbl.Text)
 		dlg.ShowDialog()
 	End Sub

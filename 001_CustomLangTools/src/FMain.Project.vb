@@ -102,7 +102,7 @@ Partial Public Class FMain
                 End If
                 ' Only the four-character code page number is stored. OpenProject rebuilds the
                 ' display label from it with CodePageStruct.Text.
-                tmpString += cmbCodepages.Items(i).ToString().Substring(0, 4)
+                tmpString += cmbCodepages.Items(i).ToString().Substring(0, CodepageLen)
             Next i
             ProjectFile.WriteLine(tmpString)
             cpleng += tmpString.Length
@@ -119,7 +119,7 @@ Partial Public Class FMain
             cpleng += tmpString.Length
 
             tmpString = txtCustomLangLbl.Text & ";" & txtCustomLangDescr.Text & ";" & _
-                cmbCodepages.Items(cmbCodepages.SelectedIndex).ToString().Substring(0, 4)
+                cmbCodepages.Items(cmbCodepages.SelectedIndex).ToString().Substring(0, CodepageLen)
             ProjectFile.WriteLine(tmpString)
             cpleng += tmpString.Length
 
@@ -218,7 +218,7 @@ Partial Public Class FMain
                 ' verify stays True, meaning the file is rejected, unless there are at least six
                 ' lines, the last one parses as an integer, and it equals the summed length of all
                 ' lines before it.
-                If allCpCnt >= 6 Then
+                If allCpCnt >= MinFileLines Then
                     If Integer.TryParse(lines(allCpCnt - 1), tmpInt) Then
                         For Start = 0 To allCpCnt - 2
                             allCpLen += lines(Start).Length
@@ -296,11 +296,11 @@ Partial Public Class FMain
 
                 StrArray = tmpString.Split(";")
 
-                txtCustomLangLbl.Text = RTrim(StrArray(0).ToString)
-                txtCustomLangDescr.Text = RTrim(StrArray(1).ToString)
+                txtCustomLangLbl.Text = RTrim(StrArray(0))
+                txtCustomLangDescr.Text = RTrim(StrArray(1))
 
                 For Start = 0 To cmbCodepages.Items.Count - 1
-                    If cmbCodepages.Items(Start).ToString().Substring(0, 4) = StrArray(2) Then
+                    If cmbCodepages.Items(Start).ToString().Substring(0, CodepageLen) = StrArray(2) Then
                         cmbCodepages.SelectedIndex = Start
                         Exit For
                     End If
@@ -610,7 +610,7 @@ Partial Public Class FMain
         If FileName <> "" Then
             ' Combo items have the form "NNNN (name)", and the first four characters are taken as
             ' the code page number for the file encoding.
-            Dim cpg As Integer = Val(cmbCodepages.Items(cmbCodepages.SelectedIndex).ToString().Substring(0, 4))
+            Dim cpg As Integer = Val(cmbCodepages.Items(cmbCodepages.SelectedIndex).ToString().Substring(0, CodepageLen))
             Dim enc1 As Encoding = Encoding.GetEncoding(cpg)
 
             Dim ExpFile As TextWriter = New StreamWriter(FileName, False, enc1)
@@ -652,7 +652,7 @@ Partial Public Class FMain
 
             Try
 
-                Dim cpg As Integer = Val(cmbCodepages.Items(cmbCodepages.SelectedIndex).ToString.Substring(0, 4))
+                Dim cpg As Integer = Val(cmbCodepages.Items(cmbCodepages.SelectedIndex).ToString.Substring(0, CodepageLen))
                 Dim enc1 As Encoding = Encoding.GetEncoding(cpg)
 
                 Dim cnt As Integer = 0

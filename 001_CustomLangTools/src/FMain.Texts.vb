@@ -107,7 +107,7 @@ Partial Public Class FMain
             ' The codepage is the first four characters of the combo item, which GetCodepages
             ' builds as "code (name)". "1252 (...)" gives 1252, and Val stops at the first
             ' non-digit, so "850 (" gives 850.
-            rdCodePage = Val(cmbCodepages.Items.Item(cmbCodepages.SelectedIndex).ToString.Substring(0, 4))
+            rdCodePage = Val(cmbCodepages.Items.Item(cmbCodepages.SelectedIndex).ToString.Substring(0, CodepageLen))
             ResetTextError()
         Else
             StatusBar2.Text = mDictionary.GetText("TXT_SRCLANG_TEXTS_RECEIVING", DTXT_SRCLANG_TEXTS_RECEIVING)
@@ -240,14 +240,14 @@ Partial Public Class FMain
         Dim codepage As Integer
         Dim newlbl As String = txtCustomLangLbl.Text
         Dim newdescr As String = txtCustomLangDescr.Text
-        codepage = Val(cmbCodepages.Items.Item(cmbCodepages.SelectedIndex).ToString.Substring(0, 4))
+        codepage = Val(cmbCodepages.Items.Item(cmbCodepages.SelectedIndex).ToString.Substring(0, CodepageLen))
 
         '<= build strings corresponding to G700 response
-        If newlbl.Length < 2 Then
-            newlbl += New String(CChar(" "), 2 - newlbl.Length)
+        If newlbl.Length < LabelLen Then
+            newlbl += New String(" "c, LabelLen - newlbl.Length)
         End If
-        If newdescr.Length < 16 Then
-            newdescr += New String(CChar(" "), 16 - newdescr.Length)
+        If newdescr.Length < DescriptionLen Then
+            newdescr += New String(" "c, DescriptionLen - newdescr.Length)
         End If
 
         '<= Send command to G250 (RS232 or Modem) step 1
@@ -362,12 +362,12 @@ Partial Public Class FMain
             '<= Send command to G250 (RS232 or Modem) step 1
             Dim txt As String = CStr(ListBox2.Items.Item(index))
             Dim srclen As Integer = ListBox1.Items.Item(index).ToString.Length
-            Dim codepage As Integer = Val(cmbCodepages.Text.Substring(0, 4))
+            Dim codepage As Integer = Val(cmbCodepages.Text.Substring(0, CodepageLen))
             ' Each text is padded with spaces to its source length, so the device gets one record
             ' as long as the source text. Longer texts are not cut here. CheckCustomLanguage
             ' rejects them before sending.
             If txt.Length < srclen Then
-                txt += New String(CChar(" "), srclen - txt.Length)
+                txt += New String(" "c, srclen - txt.Length)
             End If
             Dim rec As String = CText.ToCodePage(txt, codepage)
             ' No index goes with the text, so records are written strictly in list order, from 0
