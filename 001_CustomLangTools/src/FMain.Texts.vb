@@ -547,13 +547,13 @@ Partial Public Class FMain
     ''' is.
     ''' </summary>
     Private Function GetStringCmp(ByVal StringData As String) As String()
-        Dim inStr As Boolean = False
+        Dim inPlaceholder As Boolean = False
         Dim strData() As Char = StringData.ToCharArray()
         Dim index As Integer
         Dim cindex As Integer = 0
         Dim strarray() As String = Nothing
         For index = 0 To strData.Length - 1
-            If Not inStr Then
+            If Not inPlaceholder Then
                 If CStr(strData(index)) = "%" Then
                     If cindex = 0 Then
                         ReDim strarray(cindex)
@@ -561,7 +561,7 @@ Partial Public Class FMain
                         ReDim Preserve strarray(cindex)
                     End If
                     strarray(cindex) = CStr(strData(index))
-                    inStr = True
+                    inPlaceholder = True
                 End If
             Else
                 Dim cm As Char = strData(index)
@@ -575,7 +575,7 @@ Partial Public Class FMain
                             cm = "c" Or _
                             cm = "s" Or _
                             cm = "%" Then
-                            inStr = False
+                            inPlaceholder = False
                             cindex += 1
                         End If
                     End If
@@ -585,35 +585,35 @@ Partial Public Class FMain
         Return strarray
     End Function
     ''' <summary>
-    ''' Returns "" when srcstr carries the same placeholders as cmpstr, in the same order. Otherwise
-    ''' it returns the message to show. Callers pass the translation first and the source second.
+    ''' Returns "" when translation carries the same placeholders as source, in the same order. Otherwise
+    ''' it returns the message to show.
     ''' "%s %d" against "%d %s" fails on the first pair.
     ''' </summary>
-    Private Function CheckString(ByVal srcstr As String, ByVal cmpstr As String) As String
+    Private Function CheckString(ByVal translation As String, ByVal source As String) As String
         Dim index As Integer
         Dim res As String = ""
         Dim resstr As String = mDictionary.GetText("TXT_FMTSTR_MISSING", DTXT_FMTSTR_MISSING)
-        Dim strarrayC() As String = GetStringCmp(cmpstr)
-        Dim strarrayS() As String = GetStringCmp(srcstr)
-        If Not strarrayC Is Nothing Then
-            If strarrayS Is Nothing Then
+        Dim sourceFormats() As String = GetStringCmp(source)
+        Dim translationFormats() As String = GetStringCmp(translation)
+        If Not sourceFormats Is Nothing Then
+            If translationFormats Is Nothing Then
                 ' The source has placeholders and the translation has none, so the first source
                 ' placeholder is reported as missing.
-                res = String.Format(resstr, strarrayC(0))
+                res = String.Format(resstr, sourceFormats(0))
             Else
-                If strarrayS.Length <> strarrayC.Length Then
+                If translationFormats.Length <> sourceFormats.Length Then
                     res = mDictionary.GetText("TXT_FMTSTR_ERROR", DTXT_FMTSTR_ERROR)
                 Else
-                    For index = 0 To strarrayS.Length - 1
-                        If strarrayS(index) <> strarrayC(index) Then
-                            res = String.Format(resstr, strarrayC(index))
+                    For index = 0 To translationFormats.Length - 1
+                        If translationFormats(index) <> sourceFormats(index) Then
+                            res = String.Format(resstr, sourceFormats(index))
                             Exit For
                         End If
                     Next
                 End If
             End If
         Else
-            If Not strarrayS Is Nothing Then
+            If Not translationFormats Is Nothing Then
                 ' The source has no placeholders but the translation does.
                 res = mDictionary.GetText("TXT_FMTSTR_DELETE", DTXT_FMTSTR_DELETE)
             End If
@@ -626,8 +626,8 @@ Partial Public Class FMain
             e.KeyCode = Keys.Enter Then
             ' Enter commits the edit only if the placeholders match the source. Otherwise the text
             ' stays in the box and the error is shown.
-            Dim merr As String = CheckString(txtCustomLangText.Text, ListBox1.Items.Item(ListBox1.SelectedIndex).ToString)
-            If merr = "" Then
+            Dim errorMessage As String = CheckString(txtCustomLangText.Text, ListBox1.Items.Item(ListBox1.SelectedIndex).ToString)
+            If errorMessage = "" Then
                 ' The flag is cleared only when the committed text fits within the source length.
                 If TextError(ListBox2.SelectedIndex) > TEXTSTAT.OK AndAlso _
                     txtCustomLangText.Text.Length <= ListBox1.Items.Item(ListBox1.SelectedIndex).ToString.Length Then
@@ -639,7 +639,7 @@ Partial Public Class FMain
                 TextErrorVis(ListBox2.SelectedIndex)
                 SetErrorsGroupBox()
             Else
-                MessageBox.Show(merr, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                MessageBox.Show(errorMessage, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End If
         End If
     End Sub
