@@ -437,13 +437,13 @@ Partial Public Class FMain
                     If MessageBox.Show(mDictionary.GetText("TXT_CHECK_VERSION_COMPARE", DTXT_CHECK_VERSION_COMPARE), Application.ProductName, MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = DialogResult.OK Then
                         Dim i As Integer = 0
                         Dim c As Integer = 0
-                        Dim strText1 As New List(Of String)
-                        Dim strText2 As New List(Of String)
-                        Dim StrNew As String
+                        Dim oldSourceTexts As New List(Of String)
+                        Dim oldCustomTexts As New List(Of String)
+                        Dim customText As String
 
                         For i = 0 To ListBox1.Items.Count - 1
-                            strText1.Add(ListBox1.Items(i))
-                            strText2.Add(ListBox2.Items(i))
+                            oldSourceTexts.Add(ListBox1.Items(i))
+                            oldCustomTexts.Add(ListBox2.Items(i))
                         Next
 
                         DisableGroupBox()
@@ -472,20 +472,20 @@ Partial Public Class FMain
                         Else
                             For i = 0 To ListBox1.Items.Count - 1
 
-                                StrNew = ""
+                                customText = ""
 
                                 TextError(i) = TEXTSTAT.WRN
 
-                                For c = 0 To strText1.Count - 1
+                                For c = 0 To oldSourceTexts.Count - 1
 
                                     ' Old translations are carried over by matching trimmed source
                                     ' texts, and the first match wins. A new text with no match,
                                     ' or with an empty translation for a non-empty source, keeps
                                     ' warning 1 and an empty or blank translation.
-                                    If RTrim(ListBox1.Items(i)) = RTrim(strText1(c)) Then
-                                        StrNew = strText2(c)
+                                    If RTrim(ListBox1.Items(i)) = RTrim(oldSourceTexts(c)) Then
+                                        customText = oldCustomTexts(c)
 
-                                        If RTrim(StrNew) = "" AndAlso RTrim(ListBox1.Items(i)) <> "" Then
+                                        If RTrim(customText) = "" AndAlso RTrim(ListBox1.Items(i)) <> "" Then
                                             Exit For
                                         Else
                                             TextError(i) = TEXTSTAT.OK
@@ -495,7 +495,7 @@ Partial Public Class FMain
                                     End If
                                 Next
 
-                                ListBox2.Items.Add(StrNew)
+                                ListBox2.Items.Add(customText)
                             Next
 
                             If Not SetErrorsGroupBox() Then
@@ -656,14 +656,8 @@ Partial Public Class FMain
                 Dim enc1 As Encoding = Encoding.GetEncoding(cpg)
 
                 Dim cnt As Integer = 0
-                Dim fLines As Object
+                Dim lineCount As Integer
                 Dim tmpString As String
-                Dim custTexts As New List(Of String)
-
-                For i = 0 To ListBox2.Items.Count - 1
-                    custTexts.Add(ListBox2.Items(i))
-                Next
-
                 DisableGroupBox()
 
                 ListBox1.SelectedIndex = -1
@@ -678,12 +672,12 @@ Partial Public Class FMain
 
                 ResetTextError()
 
-                Dim fLinesA() As String
+                Dim fileLines() As String
                 Dim lineArray() As String
                 Dim index As Integer
 
-                fLinesA = System.IO.File.ReadAllLines(FileName, enc1)
-                fLines = fLinesA.Length
+                fileLines = System.IO.File.ReadAllLines(FileName, enc1)
+                lineCount = fileLines.Length
 
                 ' Every source text scans the whole file, so the cost is NumTexts times the line
                 ' count.
@@ -695,9 +689,9 @@ Partial Public Class FMain
                     TextError(i) = TEXTSTAT.WRN
 
                     cnt = 0
-                    While cnt < fLines
-                        tmpString = fLinesA(cnt)
-                        lineArray = (tmpString).Split(";")
+                    While cnt < lineCount
+                        tmpString = fileLines(cnt)
+                        lineArray = tmpString.Split(";")
                         If lineArray.Length > 1 Then
                             ' The first field only has to parse as an integer; its value is not
                             ' used for matching.
@@ -733,7 +727,7 @@ Partial Public Class FMain
                         cnt += 1
                     End While
                     ' No matching line: the translation stays empty.
-                    If cnt >= fLines Then tmpString = ""
+                    If cnt >= lineCount Then tmpString = ""
                     ListBox2.Items.Add(tmpString)
                 Next
 
