@@ -94,7 +94,6 @@ Partial Public Class FMain
 #Region "Frame events"
 
 	Private Sub btnDownCustomLang_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDownCustomLang.Click
-		Dim iostat As Integer
 		Dim index As Integer
 		Dim cnt As Integer
 		Dim str As String
@@ -106,12 +105,10 @@ Partial Public Class FMain
 
 		cnt = 0
 		index = 0
-		iostat = 0
 		' The search starts just after the selection. With nothing selected, or with the last row
 		' selected, it starts at row 0, so the search wraps.
 		If ListBox2.SelectedIndex >= 0 AndAlso ListBox2.SelectedIndex <> ListBox2.Items.Count - 1 Then
-			iostat = ListBox2.SelectedIndex + 1
-			index = iostat
+			index = ListBox2.SelectedIndex + 1
 		End If
 
 		' cnt limits the search to one full pass, so it ends even when no row matches.
@@ -148,7 +145,6 @@ Partial Public Class FMain
 	End Sub
 
 	Private Sub btnUpCustomLang_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpCustomLang.Click
-		Dim iostat As Integer
 		Dim index As Integer
 		Dim cnt As Integer
 		Dim str As String
@@ -162,10 +158,8 @@ Partial Public Class FMain
 		' The search runs backwards from just before the selection. With nothing selected, or with
 		' row 0 selected, it starts at the last row.
 		index = ListBox2.Items.Count - 1
-		iostat = ListBox2.Items.Count - 1
 		If ListBox2.SelectedIndex > 0 Then
-			iostat = ListBox2.SelectedIndex - 1
-			index = iostat
+			index = ListBox2.SelectedIndex - 1
 		End If
 
 		Do While cnt < ListBox2.Items.Count
@@ -258,7 +252,6 @@ Partial Public Class FMain
 	''' where it is and no message is shown.
 	''' </summary>
 	Private Sub GoToNextError(ByVal value As Integer)
-		Dim iostat As Integer
 		Dim index As Integer
 		Dim cnt As Integer
 
@@ -268,10 +261,8 @@ Partial Public Class FMain
 
 		cnt = 0
 		index = 0
-		iostat = 0
 		If ListBox2.SelectedIndex >= 0 AndAlso ListBox2.SelectedIndex <> ListBox2.Items.Count - 1 Then
-			iostat = ListBox2.SelectedIndex + 1
-			index = iostat
+			index = ListBox2.SelectedIndex + 1
 		End If
 
 		Do While cnt < ListBox2.Items.Count
@@ -388,12 +379,12 @@ Partial Public Class FMain
 	Private Sub btnReplace_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReplace.Click
 		Dim found As Boolean
 		Dim index As Integer
-		Dim index2 As Integer
+		Dim rank As Integer
 		Dim str As String
 		Dim msg As String
 		' One entry per translated row; the source lengths come from ListBox1, so ListBox1 needs
 		' at least as many items as ListBox2.
-		Dim il(ListBox2.Items.Count - 1) As IndexList
+		Dim ranks(ListBox2.Items.Count - 1) As IndexList
 
 		If ListBox1.Items.Count <= 0 OrElse ListBox2.Items.Count <= 0 Then
 			Exit Sub
@@ -408,11 +399,11 @@ Partial Public Class FMain
 		' Each row is ranked by its source text length so that the shortest sources get the
 		' smallest numbers and therefore the shortest placeholders.
 		For index = 0 To ListBox2.Items.Count - 1
-			il(index) = New IndexList(ListBox1.Items.Item(index).ToString.Length, index)
+			ranks(index) = New IndexList(ListBox1.Items.Item(index).ToString.Length, index)
 		Next
 		' Array.Sort is not stable, so rows whose sources have equal length get their ranks in no
 		' fixed order.
-		Array.Sort(il)
+		Array.Sort(ranks)
 
 		For index = 0 To ListBox2.Items.Count - 1
 			If RTrim(ListBox2.Items.Item(index).ToString) = "" Then
@@ -421,13 +412,13 @@ Partial Public Class FMain
 
 				' Finds this row's rank in the sorted list. Example: source lengths 5, 2 and 9
 				' sort to rows 1, 0 and 2, so an empty row 0 becomes "t1".
-				For index2 = 0 To ListBox2.Items.Count - 1
-					If il(index2).index = index Then
+				For rank = 0 To ListBox2.Items.Count - 1
+					If ranks(rank).index = index Then
 						Exit For
 					End If
 				Next
 
-				str = "t" + index2.ToString()
+				str = "t" + rank.ToString()
 				' The placeholder is written only if it fits within the source length. A
 				' one-character source never fits, because "t" plus a number is at least two
 				' characters; such rows stay empty with their status unchanged.
@@ -452,7 +443,7 @@ Partial Public Class FMain
 		Dim dlg As FGoTo
 		Dim index As Integer
 		Dim found As Boolean
-		Dim index2 As Integer
+		Dim wantedId As Integer
 		Dim str, str2 As String
 		Dim textid As Integer
 		Dim msg As String
@@ -465,7 +456,7 @@ Partial Public Class FMain
 
 		found = False
 		dlg.ShowDialog(Me)
-		index2 = dlg.Index
+		wantedId = dlg.Index
 		dlg.Dispose()
 		' A negative Index from the dialog skips the search.
 		If dlg.Index >= 0 Then
@@ -480,7 +471,7 @@ Partial Public Class FMain
 					str = str.Remove(0, 1)
 					' Leading zeros parse away, so "t007" matches 7.
 					If Integer.TryParse(str, textid) Then
-						If textid = index2 Then
+						If textid = wantedId Then
 							ListBox2.SelectedIndex = index
 							Exit Sub
 						End If
@@ -493,7 +484,7 @@ Partial Public Class FMain
 				MessageBox.Show(msg, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 			Else
 				msg = mDictionary.GetText("TXT_GOTO_NOFOUND", DTXT_GOTO_NOFOUND)
-				str2 = String.Format(msg, index2.ToString)
+				str2 = String.Format(msg, wantedId.ToString)
 				MessageBox.Show(str2, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 			End If
 		End If
@@ -515,8 +506,8 @@ Partial Public Class FMain
 	Private Sub txtCustomLangLbl_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtCustomLangLbl.KeyPress
 		Dim c As Char
 
-		' Backspace (Chr 8) must pass through unchanged, or deleting would be blocked.
-		If e.KeyChar = Chr(8) Then
+		' Backspace must pass through unchanged, or deleting would be blocked.
+		If e.KeyChar = ControlChars.Back Then
 			Exit Sub
 		End If
 
@@ -570,10 +561,10 @@ Partial Public Class FMain
 		If MessageBox.Show(mDictionary.GetText("TXT_ASK_REMOVE", DTXT_ASK_REMOVE), Application.ProductName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
 			' Matches entries made only of "t" plus digits, with optional trailing whitespace,
 			' such as "t12  ", and blanks them.
-			Dim ex As New System.Text.RegularExpressions.Regex("^t\d+\s*$")
+			Dim pattern As New System.Text.RegularExpressions.Regex("^t\d+\s*$")
 			For i As Integer = 0 To ListBox2.Items.Count - 1
 				Dim Line As String = ListBox2.Items(i)
-				Dim m As System.Text.RegularExpressions.Match = ex.Match(Line)
+				Dim m As System.Text.RegularExpressions.Match = pattern.Match(Line)
 				If m.Success Then
 					ListBox2.Items(i) = ""
 				End If

@@ -785,21 +785,21 @@ Partial Public Class FMain
 
         ' Only error and warning counts are reported. Nothing is shown when all texts are clean.
         If errors > 0 Or warnings > 0 Then
-            Dim str1 As String
-            Dim str2 As String
+            Dim template As String
+            Dim message As String
 
             If errors > 0 AndAlso warnings > 0 Then
-                str1 = mDictionary.GetText("TXT_ERR_AND_WRN_FOUND", DTXT_ERR_AND_WRN_FOUND)
-                str2 = String.Format(str1, errors.ToString(), warnings.ToString())
+                template = mDictionary.GetText("TXT_ERR_AND_WRN_FOUND", DTXT_ERR_AND_WRN_FOUND)
+                message = String.Format(template, errors.ToString(), warnings.ToString())
             ElseIf errors > 0 Then
-                str1 = mDictionary.GetText("TXT_ERRORS_FOUND", DTXT_ERRORS_FOUND)
-                str2 = String.Format(str1, errors.ToString())
+                template = mDictionary.GetText("TXT_ERRORS_FOUND", DTXT_ERRORS_FOUND)
+                message = String.Format(template, errors.ToString())
             Else
-                str1 = mDictionary.GetText("TXT_WARNINGS_FOUND", DTXT_WARNINGS_FOUND)
-                str2 = String.Format(str1, warnings.ToString())
+                template = mDictionary.GetText("TXT_WARNINGS_FOUND", DTXT_WARNINGS_FOUND)
+                message = String.Format(template, warnings.ToString())
             End If
 
-            MessageBox.Show(str2, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(message, Application.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If
     End Sub
 
@@ -811,8 +811,8 @@ Partial Public Class FMain
         Dim errors As Integer = 0
         Dim warnings As Integer = 0
         Dim i As Integer
-        Dim str1 As String
-        Dim str2 As String
+        Dim template As String
+        Dim caption As String
 
         For i = 0 To NumTexts - 1
             If TextError(i) > TEXTSTAT.OK Then
@@ -825,23 +825,23 @@ Partial Public Class FMain
         Next i
 
         If errors > 0 Or warnings > 0 Then
-            str1 = mDictionary.GetText("TXT_ERRORS_RADIOBUTTON", DTXT_ERRORS_RADIOBUTTON)
-            str2 = String.Format(str1, errors.ToString())
-            rbtnErrors.Text = str2
-            str1 = mDictionary.GetText("TXT_WARNINGS_RADIOBUTTON", DTXT_WARNINGS_RADIOBUTTON)
-            str2 = String.Format(str1, warnings.ToString())
-            rbtnWarnings.Text = str2
+            template = mDictionary.GetText("TXT_ERRORS_RADIOBUTTON", DTXT_ERRORS_RADIOBUTTON)
+            caption = String.Format(template, errors.ToString())
+            rbtnErrors.Text = caption
+            template = mDictionary.GetText("TXT_WARNINGS_RADIOBUTTON", DTXT_WARNINGS_RADIOBUTTON)
+            caption = String.Format(template, warnings.ToString())
+            rbtnWarnings.Text = caption
 
             GroupBox3.Enabled = True
 
             Return False
         Else
-            str1 = mDictionary.GetText("TXT_ERRORS_RADIOBUTTON", DTXT_ERRORS_RADIOBUTTON)
-            str2 = String.Format(str1, "0")
-            rbtnErrors.Text = str2
-            str1 = mDictionary.GetText("TXT_WARNINGS_RADIOBUTTON", DTXT_WARNINGS_RADIOBUTTON)
-            str2 = String.Format(str1, "0")
-            rbtnWarnings.Text = str2
+            template = mDictionary.GetText("TXT_ERRORS_RADIOBUTTON", DTXT_ERRORS_RADIOBUTTON)
+            caption = String.Format(template, "0")
+            rbtnErrors.Text = caption
+            template = mDictionary.GetText("TXT_WARNINGS_RADIOBUTTON", DTXT_WARNINGS_RADIOBUTTON)
+            caption = String.Format(template, "0")
+            rbtnWarnings.Text = caption
             rbtnBoth.Checked = True
 
             GroupBox3.Enabled = False
