@@ -59,21 +59,20 @@ Public Class FBalloon
         '****************************************         DRAWING        *******************************************
 
         ' Draw border.
-        gr.AddLine(upleft, upright)
-        ' The literal 20 equals ARCSIZE; keep the two equal when changing the corner size.
-        gr.AddArc(New Rectangle(upright, New Size(20, 20)), 270, 90)
+        gr.AddLine(UpLeft, UpRight)
+        gr.AddArc(New Rectangle(UpRight, New Size(ARCSIZE, ARCSIZE)), 270, 90)
         gr.AddLine(UpLeft_fine, DwnRight)
 
-        Dim rectUpRight_TO_UpLeft As New Rectangle(UpRight.X, UpLeft_In.Y, 20, 20)
+        Dim rectUpRight_TO_UpLeft As New Rectangle(UpRight.X, UpLeft_In.Y, ARCSIZE, ARCSIZE)
         gr.AddArc(rectUpRight_TO_UpLeft, 0, 90)
         gr.AddLine(DwnLeft_fine, DL_Freccia)
         gr.AddLine(DL_Freccia, DR_Freccia)
         gr.AddLine(DR_Freccia, UL_Freccia)
         gr.AddLine(UL_Freccia, DwnLeft)
-        gr.AddArc(New Rectangle(UpLeft_In, New Size(20, 20)), 90, 90)
+        gr.AddArc(New Rectangle(UpLeft_In, New Size(ARCSIZE, ARCSIZE)), 90, 90)
         gr.AddLine(UpLeft_In, UL)
 
-        Dim rectDwnLeft_TO_UpLeft As New Rectangle(UL.X, UpLeft.Y, 20, 20)
+        Dim rectDwnLeft_TO_UpLeft As New Rectangle(UL.X, UpLeft.Y, ARCSIZE, ARCSIZE)
         gr.AddArc(rectDwnLeft_TO_UpLeft, 180, 90)
         Dim ClosingLine As Point = New Point(rectDwnLeft_TO_UpLeft.Left + rectDwnLeft_TO_UpLeft.Width, rectDwnLeft_TO_UpLeft.Top)
         gr.AddLine(ClosingLine, UpLeft)

@@ -136,14 +136,14 @@ Partial Public Class FMain
         lblSearchSrcLang.Text = ""
         lblSearchCustomLang.Text = ""
         rbtnBoth.Text = mDictionary.GetText("TXT_BOTH_RADIOBUTTON", DTXT_BOTH_RADIOBUTTON)
-        Dim Text As String
-        Text = mDictionary.GetText("TXT_ERRORS_RADIOBUTTON", DTXT_ERRORS_RADIOBUTTON)
+        Dim Template As String
+        Template = mDictionary.GetText("TXT_ERRORS_RADIOBUTTON", DTXT_ERRORS_RADIOBUTTON)
         Dim FormattedText As String
         ' {0} in the translated text is filled with the starting count of 0.
-        FormattedText = String.Format(Text, "0")
+        FormattedText = String.Format(Template, "0")
         rbtnErrors.Text = FormattedText
-        Text = mDictionary.GetText("TXT_WARNINGS_RADIOBUTTON", DTXT_WARNINGS_RADIOBUTTON)
-        FormattedText = String.Format(Text, "0")
+        Template = mDictionary.GetText("TXT_WARNINGS_RADIOBUTTON", DTXT_WARNINGS_RADIOBUTTON)
+        FormattedText = String.Format(Template, "0")
         rbtnWarnings.Text = FormattedText
 
     End Sub
@@ -193,7 +193,7 @@ Partial Public Class FMain
         Dim Tentativi As Integer = 0
         Dim Tentativi2 As Integer = 0
         Dim VersionNumeric As String
-        Dim SerialPortState As CommCommandVers
+        Dim SetupCheck As CommCommandVers
         Dim Msg, FinalMsg As String
 
         Dim Port = Rs232.DeSerializePort()
@@ -244,15 +244,15 @@ Partial Public Class FMain
                         ' False.
                         Do
 
-                            SerialPortState = New CommCommandVers(m_SC)
+                            SetupCheck = New CommCommandVers(m_SC)
 
-                            SerialPortState.Start()
+                            SetupCheck.Start()
 
-                            Do While SerialPortState.Done = False
+                            Do While SetupCheck.Done = False
                                 System.Threading.Thread.Sleep(10)
                             Loop
 
-                            If SerialPortState.LastException.Number = 0 Then
+                            If SetupCheck.LastException.Number = 0 Then
 
                                 pctSerialPortState.Image = ImageList1.Images(0)
 
@@ -527,9 +527,9 @@ Partial Public Class FMain
             Port = Rs232.DeSerializePort()
 
             ' per fare l'analisi
-            Dim CustomFirmwareConfiguration As New SerialPort(Port)
+            Dim PortConfiguration As New SerialPort(Port)
 
-            CustomFirmwareConfiguration.Config(mDictionary)
+            PortConfiguration.Config(mDictionary)
 
             Port = Rs232.DeSerializePort()
             TempCom = New SerialPort(Port)
