@@ -58,7 +58,6 @@ Public Class CText
     Public Shared Function FromUnicode(ByVal str As String) As String
         Dim btString() As Byte
         Dim BString As String
-        Dim ascEncoding As System.Text.ASCIIEncoding = New System.Text.ASCIIEncoding
         Dim bUnicode As Boolean = False
         Dim iCount As Integer
         Dim nSize As Integer = 0

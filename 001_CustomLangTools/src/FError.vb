@@ -55,7 +55,6 @@ Public Class FError
     End Sub
 
     Private Sub btnReport_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReport.Click
-        Dim myConfig As Configuration
         Try
             ' An old report may be missing or locked. A failed delete is ignored, and the writer
             ' below overwrites the file.
@@ -69,9 +68,9 @@ Public Class FError
             Dim xtw As New Xml.XmlTextWriter(sw)
             With xtw
                 .WriteStartElement("root")
-                .WriteElementString("version", Application.ProductVersion.ToString)
+                .WriteElementString("version", Application.ProductVersion)
                 .WriteElementString("date", Date.Now.ToString)
-                .WriteElementString("path", Application.StartupPath.ToString)
+                .WriteElementString("path", Application.StartupPath)
                 ' The report takes the caption and text as shown in the dialog, including the
                 ' fallback text.
                 .WriteElementString("exception", lblCaption.Text)
@@ -81,7 +80,6 @@ Public Class FError
             End With
 
             'Now create the zip file and ask to send it
-            myConfig = Configuration.DeSerializeConfiguration
             With New dnzip102interop.CGZipFilesClass
                 .ZipFileName = Application.StartupPath & "\Error" & Date.Now.ToString("yyyyMMddHHmmss") & ".zip"
                 .AddFile(Application.StartupPath & "\Configuration.xml")
