@@ -7,8 +7,9 @@ Imports System.Net.Sockets
 Imports System.Net
 ''' <summary>
 ''' A Port above 0 selects a serial COM port, and 0 or less selects a TCP or UDP link; Open,
-''' Close, Read, Write and ToString all branch on that. mhRS is -1 while closed. Public
-''' read/write properties are saved to XML, except the two RS-485 flags marked XmlIgnore.
+''' Close, Read, Write and ToString all branch on that. mhRS is INVALID_HANDLE_VALUE while
+''' closed. Public read/write properties are saved to XML, except the two RS-485 flags marked
+''' XmlIgnore.
 ''' </summary>
 <Serializable()>
 Public Class Rs232
@@ -323,7 +324,7 @@ Public Class Rs232
     WriteOnly Property Dtr() As Boolean
         Set(ByVal value As Boolean)
             ' Ignored while closed, and the state is not remembered for the next Open.
-            If mhRS <> -1 Then
+            If mhRS <> INVALID_HANDLE_VALUE Then
                 If value = True Then
                     EscapeCommFunction(mhRS, Lines.SetDtr)
                 Else
@@ -352,9 +353,7 @@ Public Class Rs232
     Public Overridable ReadOnly Property InputStreamString() As String
         Get
             Dim stream As String = ""
-            Dim NextChar As Char
             Dim i As Integer
-            Dim outStr As String
             ' Each byte becomes the character with the same code, 0 to 255, so the string has
             ' exactly one character per byte. This needs a prior Read, because the buffer is
             ' Nothing until then. After a read that got nothing, the result is a single NUL
@@ -365,23 +364,6 @@ Public Class Rs232
             ' Every access of this property appends the whole reply to the log when Log is on.
             InsertLog(stream)
 
-            ' Preparo una versione ascii della stringa
-            outStr = ""
-            For Each NextChar In stream
-                If NextChar < " "c _
-                   AndAlso CStr(NextChar) <> vbCr _
-                   AndAlso CStr(NextChar) <> vbLf Then
-                    ' listo il carattere in esadecimale
-                    outStr &= AscW(NextChar).ToString("X2")
-                ElseIf NextChar <= ChrW(127) Then
-                    outStr &= NextChar
-                Else
-                    outStr &= AscW(NextChar).ToString("X2")
-                End If
-            Next NextChar
-            If outStr.EndsWith(vbCr) = False AndAlso outStr.EndsWith(vbLf) = False Then
-                outStr &= vbCrLf
-            End If
             Return stream
         End Get
     End Property
@@ -389,13 +371,13 @@ Public Class Rs232
     ''' <summary>Indica se una porta è aperta o chiusa</summary>
     ReadOnly Property IsOpen() As Boolean
         Get
-            Return (mhRS) <> -1
+            Return mhRS <> INVALID_HANDLE_VALUE
         End Get
     End Property
     ''' <summary>Restituisce lo stato delle linee di controllo</summary>
     ReadOnly Property ModemStatus() As ModemStatusBit
         Get
-            If mhRS = -1 Then Throw New ApplicationException("Please Initialize and open port before using this method")
+            If mhRS = INVALID_HANDLE_VALUE Then Throw New ApplicationException("Please Initialize and open port before using this method")
             Dim lngStatus As Integer
 
             If GetCommModemStatus(mhRS, lngStatus) = False Then
@@ -467,7 +449,7 @@ Public Class Rs232
     WriteOnly Property Rts() As Boolean
         Set(ByVal value As Boolean)
             ' As with Dtr, ignored while closed and not remembered for the next Open.
-            If mhRS <> -1 Then
+            If mhRS <> INVALID_HANDLE_VALUE Then
                 If value = True Then
                     EscapeCommFunction(mhRS, Lines.SetRts)
                 Else
@@ -516,7 +498,7 @@ Public Class Rs232
     Sub ClearInputBuffer()
         ' Discards only queued received bytes. Unlike Purge, it neither aborts a pending read
         ' nor touches the transmit side.
-        If mhRS <> -1 Then
+        If mhRS <> INVALID_HANDLE_VALUE Then
             PurgeComm(mhRS, PURGE_RXCLEAR)
         End If
     End Sub
@@ -526,17 +508,17 @@ Public Class Rs232
         ' Port decides whether the handle or the socket is released, so changing Port while
         ' open makes Close take the other branch. Errors during socket shutdown are ignored,
         ' so the channel always ends marked closed.
-        If (mhRS <> -1) Then
+        If mhRS <> INVALID_HANDLE_VALUE Then
             If miPort > 0 Then
                 CloseHandle(mhRS)
-                mhRS = -1
+                mhRS = INVALID_HANDLE_VALUE
             Else
                 Try
                     mSocket.Shutdown(SocketShutdown.Both)
                     mSocket.Close()
                 Catch ex As Exception
                 End Try
-                mhRS = -1
+                mhRS = INVALID_HANDLE_VALUE
             End If
 
         End If
@@ -579,7 +561,7 @@ Public Class Rs232
                 Throw New CIOChannelException("Unable to opne COM " & ee.Message & miPort.ToString)
             End Try
 
-            If mhRS <> -1 Then
+            If mhRS <> INVALID_HANDLE_VALUE Then
 
                 Try
                     ' Imposto i buffer di scambio
@@ -619,7 +601,7 @@ Public Class Rs232
                 Catch ee As Exception
                     ' The port is released, so it stays free and IsOpen reports it closed.
                     CloseHandle(mhRS)
-                    mhRS = -1
+                    mhRS = INVALID_HANDLE_VALUE
                     InsertLog("Unable to set COM" & miPort.ToString & vbCrLf)
                     Throw New CIOChannelException("Unable to set COM" & miPort.ToString)
                 End Try
@@ -669,7 +651,7 @@ Public Class Rs232
                 mhRS = 1
                 mSocket.Blocking = True
             Else
-                mhRS = -1
+                mhRS = INVALID_HANDLE_VALUE
                 mSocket.Close()
                 InsertLog("Connection with server failed. IP: " & mIPAddress & " Port: " & mTCPPort.ToString & vbCrLf)
                 Throw New CIOChannelException("Connection error")
@@ -761,7 +743,7 @@ Public Class Rs232
     End Function
 
     Private Sub pSetTimeout()
-        If mhRS = -1 Then Exit Sub
+        If mhRS = INVALID_HANDLE_VALUE Then Exit Sub
         Dim ct As COMMTIMEOUTS
 
         ' A zero interval means no gap limit between bytes, so a read ends when the requested
@@ -802,7 +784,7 @@ Public Class Rs232
         If Bytes2Read = 0 Then
             Bytes2Read = miBufferSize
         End If
-        If mhRS = -1 Then
+        If mhRS = INVALID_HANDLE_VALUE Then
             Return 0
         End If
         Thread.Sleep(1)
@@ -906,7 +888,7 @@ Public Class Rs232
         Dim LastNBytes As Integer
         Dim ElapsedTime As Integer = 0
 
-        If mhRS = -1 Then
+        If mhRS = INVALID_HANDLE_VALUE Then
             InsertLog("WRITE ERROR 1: NO FILE HANDLE" & vbCrLf)
             CommCommandFunctions.FileLog("WRITE ERROR 1: NO FILE HANDLE")
             Return False
@@ -934,21 +916,6 @@ Public Class Rs232
                 PurgeComm(mhRS, PURGE_TXABORT Or PURGE_TXCLEAR Or PURGE_RXABORT Or PURGE_RXCLEAR)
                 CommCommandFunctions.FileLog("PURGE END 1.1")
                 CommCommandFunctions.FileLog("WRITE BEGIN 1")
-                Dim outStr As String = ""
-                Dim n As Integer
-                Dim C As Byte
-                For n = 0 To buffer.Length - 1
-                    C = buffer(n)
-                    If (C < &H20 AndAlso C <> &HD AndAlso C <> &HA) OrElse C > &H7F Then
-                        outStr &= C.ToString("X2")
-                    Else
-                        outStr &= ChrW(C)
-                    End If
-                Next
-
-                If outStr.EndsWith(vbCr) = False AndAlso outStr.EndsWith(vbLf) = False Then
-                    outStr &= vbCrLf
-                End If
                 InsertLog("TX: " & System.Text.Encoding.Default.GetString(buffer))
 
                 RetVal = WriteFile(mhRS, buffer, buffer.Length, nbytes, mOverlapped)
@@ -1001,22 +968,6 @@ Public Class Rs232
         Else
             If CheckServerConnection() Then
                 Try
-                    Dim outStr As String = ""
-                    Dim n As Integer
-                    Dim C As Byte
-                    For n = 0 To buffer.Length - 1
-                        C = buffer(n)
-                        If (C < &H20 AndAlso C <> &HD AndAlso C <> &HA) OrElse C > &H7F Then
-                            outStr &= C.ToString("X2")
-                        Else
-                            outStr &= ChrW(C)
-                        End If
-                    Next
-
-                    If outStr.EndsWith(vbCr) = False AndAlso outStr.EndsWith(vbLf) = False Then
-                        outStr &= vbCrLf
-                    End If
-
                     nbytes = mSocket.Send(buffer, buffer.Length, SocketFlags.None)
                     If nbytes = 0 Then
                         InsertLog("SERVER ERROR" & vbCrLf)
@@ -1042,7 +993,7 @@ Public Class Rs232
         Dim RetVal As Integer
         Dim LastNBytes As Integer
         Dim ElapsedTime As Integer = 0
-        If mhRS = -1 Then
+        If mhRS = INVALID_HANDLE_VALUE Then
             InsertLog("WRITE ERROR 2: NO FILE HANDLE" & vbCrLf)
             CommCommandFunctions.FileLog("WRITE ERROR 2: NO FILE HANDLE")
             Return False
@@ -1061,7 +1012,7 @@ Public Class Rs232
             InsertLog(Buffer)
             ' Declare marshals the string as ANSI, one byte per character in a single-byte
             ' code page, which is why nbytes is compared with Buffer.Length below.
-            RetVal = WriteFileString(mhRS, Buffer.ToString, Buffer.Length, nbytes, mOverlapped)
+            RetVal = WriteFileString(mhRS, Buffer, Buffer.Length, nbytes, mOverlapped)
             LastNBytes = nbytes
             If (RetVal = 0) Then
                 Dim lastError As Integer = GetLastError
@@ -1140,7 +1091,7 @@ Public Class Rs232
     Function Purge() As Boolean
 
         ' Returns False only when the port is closed; the PurgeComm result is not checked.
-        If mhRS = -1 Then
+        If mhRS = INVALID_HANDLE_VALUE Then
             CommCommandFunctions.FileLog("PURGE ERROR 3: NO FILE HANDLE")
             Return False
         End If
@@ -1157,7 +1108,7 @@ Public Class Rs232
     ''' </summary>
     Public Sub New()
         ' imposto i valori di default
-        mhRS = -1 ' Inizialmente l'handle è inesistente
+        mhRS = INVALID_HANDLE_VALUE ' Inizialmente l'handle è inesistente
         ' Port 1 means a new instance starts in serial mode; Port must be set to 0 or less for
         ' a network link. RxTxTimeout stays 0, so pending reads and writes are polled until
         ' the driver finishes.
