@@ -56,7 +56,7 @@ Public Class CommCommandWriteSetup
     Public Sub Start()
         Dim Setup As New System.Text.StringBuilder("")
         Dim CloseCom As Boolean
-        Dim InResp As String
+        Dim Record As String
         Dim InCom As String
         Dim InWait As Boolean
         Dim OutWaiting As Boolean
@@ -88,7 +88,7 @@ Public Class CommCommandWriteSetup
 
 
 
-        InResp = ""
+        Record = ""
         InCom = ""
         InWait = False
         SendSetup = True
@@ -181,7 +181,7 @@ Public Class CommCommandWriteSetup
             Dim StartPos As Integer
             Dim SetupLen As Integer
 
-            Dim StartPosRow As Integer
+            Dim LineEnd As Integer
             Dim AddString As String
             Dim RecordAddress As Integer
             Dim OldWriteAdd As Integer
@@ -232,13 +232,13 @@ Public Class CommCommandWriteSetup
 
                     If SendSetup Then
                         If StartPos < SetupValue.Length Then
-                            ' InStr is 1-based, so StartPosRow - 1 chars is the line without
+                            ' InStr is 1-based, so LineEnd - 1 chars is the line without
                             ' its CRLF.
-                            StartPosRow = InStr(SetupValue.Substring(StartPos), vbCrLf, CompareMethod.Text)
+                            LineEnd = InStr(SetupValue.Substring(StartPos), vbCrLf, CompareMethod.Text)
                             ' A last record with no CRLF runs to the end of the text.
-                            If StartPosRow = 0 Then StartPosRow = SetupValue.Length - StartPos + 1
-                            If StartPosRow > 0 Then
-                                InResp = SetupValue.Substring(StartPos, StartPosRow - 1)
+                            If LineEnd = 0 Then LineEnd = SetupValue.Length - StartPos + 1
+                            If LineEnd > 0 Then
+                                Record = SetupValue.Substring(StartPos, LineEnd - 1)
                                 Shifted = False
 
                                 If FromWrite > 0 Then
@@ -246,7 +246,7 @@ Public Class CommCommandWriteSetup
                                     ' Only the first record sent is rebuilt. It begins at
                                     ' FromWrite and keeps its old data and old checksum.
                                     If FirstSend Then
-                                        Dim Add As Integer
+                                        Dim ByteCount As Integer
                                         Dim Lun As String
                                         Dim Indirizzo As String
                                         Dim chksum As Integer
@@ -260,8 +260,8 @@ Public Class CommCommandWriteSetup
                                         ' New count = (data + old checksum) bytes + 3 address
                                         ' bytes. For example, 11 data bytes + checksum = 24
                                         ' chars gives 15 = "0F".
-                                        Add = InResp.Length \ 2 + 3
-                                        Lun = Hex(Add)
+                                        ByteCount = Record.Length \ 2 + 3
+                                        Lun = Hex(ByteCount)
 
                                         'we take the first command ttt044srcashh.....hhcs
                                         'where ttt is the len of the command
@@ -288,12 +288,12 @@ Public Class CommCommandWriteSetup
                                         End If
 
                                         'Lunghezza comando S2 + LUNGHEZZA ADDRESS E LC TOLTE 4 BYTE FINALI)
-                                        InResp = "S2" + Lun + Indirizzo + InResp.Substring(0, InResp.Length - 2)
+                                        Record = "S2" + Lun + Indirizzo + Record.Substring(0, Record.Length - 2)
 
 
                                         'makes checksum now
 
-                                        chksum = CheckSumMot.Calculate(InResp.Substring(2))
+                                        chksum = CheckSumMot.Calculate(Record.Substring(2))
 
 
                                         ' Added for proper conversion on System 5 ; the problem 
@@ -309,21 +309,21 @@ Public Class CommCommandWriteSetup
                                             Sum = "0" + Sum
                                         End If
 
-                                        InResp = InResp + Sum
+                                        Record = Record + Sum
 
                                     End If
 
                                 End If
                                 'Added for System 5 - it implicates one or more writings wherein the second command has to be sent
                                 ' comprised of the Setup EEPROM address.
-                                AddString = InResp.Substring(4, 6)
+                                AddString = Record.Substring(4, 6)
 
                                 RecordAddress = CInt("&H" & AddString)
 
                                 ' A record past ToWrite needs the RAM area opened once. There
                                 ' are at most 5 tries, with 200 ms between failures.
                                 If RecordAddress > ToWrite AndAlso Not RamAreaOpen Then
-                                    Dim re As Integer = 5
+                                    Dim Tries As Integer = 5
 
                                     Do
                                         RamOpen = New CommCommandSetSetupRamArea(mCommPort)
@@ -336,9 +336,9 @@ Public Class CommCommandWriteSetup
                                             System.Threading.Thread.Sleep(200)
                                         End If
 
-                                        re -= 1
+                                        Tries -= 1
 
-                                    Loop While RamOpen.LastException.Number <> 0 AndAlso re > 0
+                                    Loop While RamOpen.LastException.Number <> 0 AndAlso Tries > 0
 
 
                                     If RamOpen.LastException.Number = 0 Then
@@ -352,17 +352,17 @@ Public Class CommCommandWriteSetup
                                 End If
 
                                 ' Steps over the line and its 2-char CRLF.
-                                StartPos = StartPos + (StartPosRow + 1)
+                                StartPos = StartPos + (LineEnd + 1)
                             End If
                         Else
-                            ' Past the end: an empty InResp ends the loop below.
-                            InResp = ""
+                            ' Past the end: an empty Record ends the loop below.
+                            Record = ""
                         End If
                         ' The next record is taken only after this one is acknowledged.
                         SendSetup = False
                     End If
 
-                    If InResp <> "" Then
+                    If Record <> "" Then
                         Dim ExpectedResponse As String
                         Dim ioresponse As String
 
@@ -379,12 +379,12 @@ Public Class CommCommandWriteSetup
                                 'OLD WAY OF PROGRAMMING A DEVIDE
                                 'NOW WE DONT ADD A ADD,ADD,ADDFIRST COMMAND BUT
                                 'NEXT TO ALL S2 COMMANDS WE ADD THE OFSET BY THE LENGHT
-                                InResp = CommCommandReadSetup.MotAddFrameAddress(InResp & vbCrLf, -(ToWrite + 1))
-                                InResp = InResp.Substring(0, InResp.Length - 2)
+                                Record = CommCommandReadSetup.MotAddFrameAddress(Record & vbCrLf, -(ToWrite + 1))
+                                Record = Record.Substring(0, Record.Length - 2)
 
                             End If
 
-                            Dim WriteCommand As New CommCommandSend(mCommPort, InResp)
+                            Dim WriteCommand As New CommCommandSend(mCommPort, Record)
                             WriteCommand.Start(2000)
                             While Not WriteCommand.Done
                                 System.Threading.Thread.Sleep(10)
@@ -423,7 +423,7 @@ Public Class CommCommandWriteSetup
                         ' The accumulated reply must equal the expected text exactly; any
                         ' other text leads to a resend after the timeout.
                         If InCom = ExpectedResponse Then
-                            Setup.Append(InResp & vbCrLf)
+                            Setup.Append(Record & vbCrLf)
                             OnProgress(New Dallaza.Communication.CommCommandProgressEventArgs(Setup, SetupLen))
                             OutWaiting = False
                             SendSetup = True
