@@ -18,7 +18,7 @@ Public Class FMainJobsTests
         mFixture = fixture
         f = fixture.Open()
         Using closer As New DialogCloser()
-            f.ToolStripButton2.PerformClick()
+            f.btnNew.PerformClick()
         End Using
         Assert.Equal(12, f.ListBox2.Items.Count)
         ' The window's timer gives the toolbar, Import and Export back once the link is closed.
@@ -152,7 +152,7 @@ Public Class FMainJobsTests
                                   find.checkboxUppercase.Checked = False
                                   find.btnOk.PerformClick()
                               End Sub
-            f.ToolStripButton8.PerformClick()
+            f.btnFind.PerformClick()
         End Using
         Dim cfg As Configuration = Configuration.DeSerializeConfiguration()
         Assert.True(cfg.WholeWords)
@@ -170,7 +170,7 @@ Public Class FMainJobsTests
                                   find.rbtnUp.Checked = True
                                   find.btnOk.PerformClick()
                               End Sub
-            f.ToolStripButton8.PerformClick()
+            f.btnFind.PerformClick()
         End Using
         cfg = Configuration.DeSerializeConfiguration()
         Assert.Equal({False, True, True}, {cfg.WholeWords, cfg.UppercaseWord, cfg.UpDirection})
@@ -216,7 +216,7 @@ Public Class FMainJobsTests
     Private Function SaveAs(ByVal file As String) As String()
         Using closer As New DialogCloser()
             closer.OnDialog = Sub(d) If d.GetType().Name.Contains("Dialog") Then ChooseFile(f.SaveFileDialog1, file)
-            f.ToolStripButton7.PerformClick()
+            f.btnSaveAs.PerformClick()
             Return closer.Seen.ToArray()
         End Using
     End Function
@@ -224,7 +224,7 @@ Public Class FMainJobsTests
     Private Function OpenProject(ByVal file As String) As String()
         Using closer As New DialogCloser(DialogResult.No)
             closer.OnDialog = Sub(d) If d.GetType().Name.Contains("Dialog") Then ChooseFile(f.OpenFileDialog1, file)
-            f.ToolStripButton4.PerformClick()
+            f.btnOpen.PerformClick()
             Return closer.Seen.ToArray()
         End Using
     End Function
@@ -239,7 +239,7 @@ Public Class FMainJobsTests
         Assert.Equal("DEMOSCL 010203", lines(0))
         Assert.Equal(lines.Take(lines.Length - 1).Sum(Function(l) l.Length).ToString(), lines.Last())
         f.ListBox2.Items(1) = "Netto %5.2f"
-        f.ToolStripButton6.PerformClick()
+        f.btnSave.PerformClick()
         Assert.Contains("Net %5.2f kg;Netto %5.2f", IO.File.ReadAllLines(file))
 
         OpenProject(file)
@@ -321,10 +321,10 @@ Public Class FMainJobsTests
             other.Send("LANGCODE,0,GB")
             other.Send("LANGCODE,2,EN")
             WithScale(other, Sub()
-                                 Click(f.ToolStripButton2, DialogResult.No)
+                                 Click(f.btnNew, DialogResult.No)
                                  Assert.Equal(2, f.cmbLanguages.SelectedIndex)
                                  other.Send("LANGCODE,2,RU")
-                                 Click(f.ToolStripButton2, DialogResult.No)
+                                 Click(f.btnNew, DialogResult.No)
                                  Assert.Equal(0, f.cmbLanguages.SelectedIndex)
                                  Assert.Equal("Weight", f.ListBox1.Items(0))
                              End Sub)
@@ -343,7 +343,7 @@ Public Class FMainJobsTests
                                       lang.btnOk.PerformClick()
                                   End If
                               End Sub
-            f.ToolStripButton3.PerformClick()
+            f.btnLanguage.PerformClick()
             Assert.Equal("CustomLangTools|The selected language will be active the next time the application starts. Restart the application right now?", closer.Seen.Last())
         End Using
         Assert.Equal({"English", "Italiano"}, listed.OrderBy(Function(x) x).ToArray())
@@ -355,7 +355,7 @@ Public Class FMainJobsTests
         Dim about As String = Nothing
         Using closer As New DialogCloser()
             closer.OnDialog = Sub(d) about = CType(d, FInfo).lblInfo.Text
-            f.ToolStripButton5.PerformClick()
+            f.btnAbout.PerformClick()
             Assert.Equal({"About|"}, closer.Seen.ToArray())
         End Using
         Assert.StartsWith(Dallaza.Product.ProductName & vbCrLf & "Version 1.0.0", about)

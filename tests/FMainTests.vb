@@ -45,7 +45,7 @@ Public Class FMainTests
     Private Function OpenNew(Optional ByVal language As String = "English") As FMain
         Dim f As FMain = mFixture.Open(language)
         Using closer As New DialogCloser()
-            f.ToolStripButton2.PerformClick()
+            f.btnNew.PerformClick()
             Assert.Equal({"CustomLangTools|Receptionion successfully!"}, closer.Seen.ToArray())
         End Using
         Return f
@@ -59,7 +59,7 @@ Public Class FMainTests
         f = mFixture.Open("Italiano")
         Assert.Equal("Lingua sorgente", f.GroupBox1.Text)
         Assert.Equal("Invia testi", f.btnSendCustomTexts.Text)
-        Assert.Equal("Apri progetto", f.ToolStripButton4.ToolTipText)
+        Assert.Equal("Apri progetto", f.btnOpen.ToolTipText)
     End Sub
 
     <Fact>

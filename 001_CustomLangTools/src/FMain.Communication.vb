@@ -104,14 +104,14 @@ Partial Public Class FMain
 
         LoadLanguageIcon()
 
-        ToolStripButton1.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_EXIT", DTXT_TOOLTIP_EXIT)
-        ToolStripButton2.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_NEW", DTXT_TOOLTIP_NEW)
-        ToolStripButton3.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_LANGUAGE", DTXT_TOOLTIP_LANGUAGE)
-        ToolStripButton4.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_OPEN", DTXT_TOOLTIP_OPEN)
-        ToolStripButton5.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_ABOUT", DTXT_TOOLTIP_ABOUT)
-        ToolStripButton6.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_SAVE", DTXT_TOOLTIP_SAVE)
-        ToolStripButton7.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_SAVE_AS", DTXT_TOOLTIP_SAVE_AS)
-        ToolStripButton8.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_FIND", "Find")
+        btnExit.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_EXIT", DTXT_TOOLTIP_EXIT)
+        btnNew.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_NEW", DTXT_TOOLTIP_NEW)
+        btnLanguage.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_LANGUAGE", DTXT_TOOLTIP_LANGUAGE)
+        btnOpen.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_OPEN", DTXT_TOOLTIP_OPEN)
+        btnAbout.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_ABOUT", DTXT_TOOLTIP_ABOUT)
+        btnSave.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_SAVE", DTXT_TOOLTIP_SAVE)
+        btnSaveAs.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_SAVE_AS", DTXT_TOOLTIP_SAVE_AS)
+        btnFind.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_FIND", "Find")
         btnSerialPortConfiguration.ToolTipText = mDictionary.GetText("TXT_TOOLTIP_COMMUNICATION", DTXT_TOOLTIP_COMMUNICATION)
         GroupBox1.Text = mDictionary.GetText("TXT_GROUPBOX1", DTXT_GROUPBOX1)
         GroupBox2.Text = mDictionary.GetText("TXT_GROUPBOX2", DTXT_GROUPBOX2)
@@ -180,7 +180,7 @@ Partial Public Class FMain
 
         End Select
 
-        ToolStripButton3.Image = Img
+        btnLanguage.Image = Img
 
     End Sub
 
@@ -419,13 +419,13 @@ Partial Public Class FMain
 
 #Region " Gestione Pulsanti ToolStrip1"
 
-    Private Sub ToolStripButton1_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripButton1.Click
+    Private Sub btnExit_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnExit.Click
 
         Me.Close()
 
     End Sub
 
-    Private Sub ToolStripButton2_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripButton2.Click
+    Private Sub btnNew_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnNew.Click
 
         Dim AnswerSave As Boolean
 
@@ -473,7 +473,7 @@ Partial Public Class FMain
 
     End Sub
 
-    Private Sub ToolStripButton8_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripButton8.Click
+    Private Sub btnFind_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnFind.Click
 
         Dim Search As New FFind
 
@@ -487,7 +487,7 @@ Partial Public Class FMain
 
     End Sub
 
-    Private Sub ToolStripButton3_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripButton3.Click
+    Private Sub btnLanguage_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnLanguage.Click
 
         Dim SelectLang As New FLanguage
 
@@ -538,7 +538,7 @@ Partial Public Class FMain
 
     End Sub
 
-    Private Sub ToolStripButton5_Click(ByVal sender As Object, ByVal e As EventArgs) Handles ToolStripButton5.Click
+    Private Sub btnAbout_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnAbout.Click
         Dim info As New FInfo
 
         info.Apri(False)

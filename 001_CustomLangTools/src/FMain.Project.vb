@@ -149,7 +149,7 @@ Partial Public Class FMain
     ''' <summary>
     ''' Save As: always asks for a file name. Saving is allowed only while TextsOk is set.
     ''' </summary>
-    Private Sub ToolStripButton7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton7.Click
+    Private Sub btnSaveAs_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveAs.Click
         If TextsOk Then
 
 
@@ -177,7 +177,7 @@ Partial Public Class FMain
         End If
     End Sub
 
-    Private Sub ToolStripButton6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripButton6.Click
+    Private Sub btnSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSave.Click
         If TextsOk Then
             SavePage()
         End If
@@ -367,7 +367,7 @@ Partial Public Class FMain
         End If
     End Function
 
-    Private Sub ToolStripButton4_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStripButton4.Click
+    Private Sub btnOpen_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOpen.Click
         ' open file
         If AskSave() Then
             OpenFileDialog1.Filter = DTXT_FILTER_PRJ

@@ -34,7 +34,7 @@ Partial Public Class FMain
     Friend WithEvents lblSearchCustomLang As System.Windows.Forms.Label
     Friend WithEvents btnGoTo As System.Windows.Forms.Button
     Friend WithEvents btnReplace As System.Windows.Forms.Button
-    Friend WithEvents ToolStripButton8 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents btnFind As System.Windows.Forms.ToolStripButton
     Friend WithEvents ImageListFlags As System.Windows.Forms.ImageList
     Friend WithEvents cmbSections As System.Windows.Forms.ComboBox
     Friend WithEvents btnSaveRes As System.Windows.Forms.Button
