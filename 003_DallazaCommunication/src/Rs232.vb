@@ -1231,9 +1231,7 @@ Public Class Rs232
         Catch ex As Exception
             Return New Rs232
         Finally
-            If strstream IsNot Nothing Then
-                strstream.Clone()
-            End If
+            myReader.Close()
         End Try
     End Function
 
